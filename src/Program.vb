@@ -1,0 +1,5 @@
+Module Program
+    Sub Main()
+        Application.Run(frmControl)
+    End Sub
+End Module
