@@ -730,6 +730,10 @@ ran:            If lngWL <> 999 Then
 
         If bKEOutput Then
             ' KE-Output
+            ' The writers are flushed into their memory streams, and the counts become the upper
+            ' indices that streamToArray and seriesToFile take.
+            wrKE1.Flush() : wrKE2.Flush() : wrKE3.Flush() : wrKE4.Flush() : wrKE5.Flush()
+            For i = 0 To 4 : lngCount(i) -= 1 : Next i
             VL = Disaggregator.streamToArray(lngCount(4), memKE5)
             VL2 = Disaggregator.streamToArray(lngCount(3), memKE4)
             VL4 = Disaggregator.streamToArray(lngCount(2), memKE3)

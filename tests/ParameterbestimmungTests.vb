@@ -1,0 +1,48 @@
+Public Class ParameterbestimmungTests
+
+    Private Const strTGW As String = "CREATE TABLE KDB_TGW_SoHJ (Datum TEXT, Kalib REAL);" & vbCrLf & "CREATE TABLE KDB_TGW_WiHJ (Datum TEXT, Kalib REAL);" & vbCrLf
+
+    ''' <summary>
+    ''' A winter day wet in hour 10; summer day A wet in hours 10 and 11 (one 2-hour block),
+    ''' summer day B wet in hours 12 and 20 (two 8-hour blocks). All three are isolated days.
+    ''' </summary>
+    Private Function writeKalib() As String
+        writeDB("Tageswerte.mdb", strTGW)
+        Return writeTage("Kalib", tageDay(#1/15/2000#, 10, 0.5), tageDay(#6/10/2000#, 10, 2.0, 11, 1.0), tageDay(#6/20/2000#, 12, 1.0, 20, 2.0))
+    End Function
+
+    <Fact>
+    Public Sub calcCascade_writes_parameter_files_that_the_readers_take_back()
+        Kalibrator.calcCascade(writeKalib(), False, True)
+        Dim P As Disaggregator.structParam = readParameters("Kalib", False)
+
+        ' day level, below mean, isolated: scheme 2 (A) and scheme 4 (B), half each
+        Assert.Equal(0.5, P.dblDivBF3(2, 0, 0, 3, 0, 0))
+        Assert.Equal(0.5, P.dblDivBF3(4, 0, 0, 3, 0, 0))
+        Assert.Equal(1.0, P.dblDivBF3(2, 0, 0, 3, 0, 1))
+        ' 8 hours: A's block wet in its first half; B's first block (a starting box) in its second
+        Assert.Equal(1.0, P.dblDivBF2(1, 0, 0, 3, 1, 0))
+        Assert.Equal(1.0, P.dblDivBF2(0, 0, 0, 0, 1, 0))
+        ' 2 hours: B's blocks below the mean are wet in one hour, A's above it in both
+        Assert.Equal(1.0, P.dblDivBF2(1, 0, 0, 3, 3, 0))
+        Assert.Equal(1.0, P.dblDivBF2(2, 1, 0, 3, 3, 0))
+        ' mean volumes: day 3.0, 2 hours (3 + 1 + 2) / 3, 8 hours starting box 1.0, no sample 99
+        Assert.Equal(3.0, P.dblBorders(3, 0, 0, 0))
+        Assert.Equal(2.0, P.dblBorders(3, 0, 3, 0))
+        Assert.Equal(1.0, P.dblBorders(0, 0, 1, 0))
+        Assert.Equal(99.0, P.dblBorders(0, 0, 0, 0))
+        Assert.Equal(0.5, P.dblBorders(3, 0, 0, 1))
+        ' weighting factor classes: B's first share 1/3 in class 2, A's 2/3 in class 4
+        Assert.Equal(1.0, P.dblWF(2, 0, 0, 3, 3, 0))
+        Assert.Equal(1.0, P.dblWF(4, 1, 0, 3, 2, 0))
+
+        ' "Alle Ebenen ausgeben": the core-period values of each level
+        Dim strKE As String = programPath("Logs\Kalib_KE_Reihen") & "Kalib_Kalib_KE"
+        Assert.Equal({"0.5", "3", "3"}, File.ReadAllLines(strKE & "1.txt").Select(Function(s) s.Split(";"c)(2)))
+        Assert.Equal({"0.5", "0", "0", "3", "0", "0", "1", "2", "0"}, File.ReadAllLines(strKE & "2.txt").Select(Function(s) s.Split(";"c)(2)))
+        Assert.Equal(18, File.ReadAllLines(strKE & "3.txt").Length)
+        Assert.Equal(36, File.ReadAllLines(strKE & "4.txt").Length)
+        Assert.Equal("2", File.ReadAllLines(strKE & "5.txt")(24 + 2).Split(";"c)(2))
+    End Sub
+
+End Class
