@@ -45,4 +45,23 @@ Public Class ParameterbestimmungTests
         Assert.Equal("2", File.ReadAllLines(strKE & "5.txt")(24 + 2).Split(";"c)(2))
     End Sub
 
+    <Fact>
+    Public Sub calcCascade_with_weather_patterns_counts_the_rainy_days_per_pattern()
+        Dim strTage As String = writeKalib()
+        writeDB("WL_WEREXIV.mdb", "CREATE TABLE objWL_ERA40_Re_feuchte (Datum TEXT, ZC INTEGER);" & vbCrLf &
+            "INSERT INTO objWL_ERA40_Re_feuchte VALUES ('2000-01-01', 1), ('2000-01-15', 5), ('2000-06-10', 2), ('2000-06-20', 2), ('2000-12-31', 1);")
+
+        Kalibrator.calcCascade(strTage, True, False)
+
+        Dim strSommer() As String = File.ReadAllLines(programPath("Stationen_Parameter") & "WL_Kalib_Parameter_Sommer.txt")
+        Assert.Equal("0;2;0;0;0;0;0;0", strSommer(Array.IndexOf(strSommer, "[Besetzung Wetterlagenklassen]") + 1))
+        Dim strWinter() As String = File.ReadAllLines(programPath("Stationen_Parameter") & "WL_Kalib_Parameter_Winter.txt")
+        Assert.Equal("0;0;0;0;1;0;0;0", strWinter(Array.IndexOf(strWinter, "[Besetzung Wetterlagenklassen]") + 1))
+        Dim P As Disaggregator.structParam = readParameters("Kalib", True)
+        Assert.Equal(0.5, P.dblDivBF3(2, 0, 1, 3, 0, 0))
+        Assert.Equal(1.0, P.dblDivBF3(2, 0, 4, 3, 0, 1))
+        Assert.Equal(3.0, P.dblBorders(3, 1, 0, 0))
+        Assert.Equal(99.0, P.dblBorders(3, 0, 0, 0))
+    End Sub
+
 End Class
