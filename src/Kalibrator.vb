@@ -496,7 +496,7 @@ Module Kalibrator
                     ' parameters cover only the days before it.
                     If dtSD <= dtMax And dtSD >= dtMin Then
                         lngWL = getWL(conWetterlage, dtSD, strConstTabWLRe)
-                        If lngWL = 999 Then GoTo ran
+                        If lngWL = 999 Then Continue While
                         Calibration.lngNWL(lngWL, intJZ) += 1
                     Else
                         If dtSD < dtMin Then
@@ -581,7 +581,7 @@ ran:            If lngWL <> 999 Then
 
                     IndWD = 2
                     ' 4-Stunden-Volumina
-                    For i = 2 To 8
+                    For i = 2 To 7
                         If VL4(i) > 0 Then
                             PositionClass1 = getPositionClass(VL4(i - 1), VL4(i + 1))
                             VolumeClass = getVolumeClass(dblBorders(PositionClass1, lngWL, IndWD, intJZ), VL4(i))
@@ -1255,12 +1255,14 @@ ran:            If lngWL <> 999 Then
                     ' Laden der Tageswerte des Vor- und Folgetages
                     storeSD = getTGW(con, nDate, strStation, "KDB_TGW" & strExt)
                     If storeSD(0) = -9.9 Then
+                        storeSD(0) = 0
                         For h = 0 To 3
                             If storeRainSD(h) > 0 Then storeSD(0) = storeSD(0) + storeRainSD(h)
                         Next h
                     End If
                     ' Fehlender Folgetag: Nachlauf ab 16 Uhr einbeziehen
                     If storeSD(1) = -9.9 Then
+                        storeSD(1) = 0
                         For h = 16 To 19
                             If storeRainSD(h) > 0 Then storeSD(1) = storeSD(1) + storeRainSD(h)
                         Next h

@@ -64,4 +64,32 @@ Public Class ParameterbestimmungTests
         Assert.Equal(99.0, P.dblBorders(3, 0, 0, 0))
     End Sub
 
+    <Fact>
+    Public Sub calcCascade_counts_the_4_hour_splits_of_the_core_period_only()
+        ' core blocks wet in one half (hour 10); hours 8 to 11 of the next day, indices 32 to
+        ' 35, are the next day's first core block and wet in both halves
+        writeDB("Tageswerte.mdb", strTGW)
+        Kalibrator.calcCascade(writeTage("Kalib", tageDay(#6/10/2000#, 10, 1.0, 32, 1.0, 33, 1.0, 34, 1.0, 35, 1.0)), False, False)
+
+        Dim P As Disaggregator.structParam = readParameters("Kalib", False)
+        For VK As Integer = 0 To 1
+            For PK As Integer = 0 To 3
+                Assert.Equal(0.0, P.dblDivBF2(2, VK, 0, PK, 2, 0))
+            Next
+        Next
+        Assert.Equal(1.0, P.dblDivBF2(0, 0, 0, 3, 2, 0))
+    End Sub
+
+    <Fact>
+    Public Sub a_missing_day_before_is_replaced_by_the_pre_run_rain_as_calcCascade_does()
+        ' 3.0 mm in the pre-run, the day before NULL, the day after dry: an ending box
+        writeDB("Tageswerte.mdb", strTGW & "INSERT INTO KDB_TGW_SoHJ VALUES ('2000-06-09', NULL), ('2000-06-11', 0);")
+        Kalibrator.calcCascade(writeTage("Kalib", tageDay(#6/10/2000#, 2, 3.0, 10, 1.0)), False, False)
+
+        Dim P As Disaggregator.structParam = readParameters("Kalib", False)
+        Assert.Equal(1.0, P.dblBorders(2, 0, 0, 0))
+        Assert.Equal(99.0, P.dblBorders(3, 0, 0, 0))
+        Assert.Equal(1.0, P.dblDivBF3(2, 0, 0, 2, 0, 0))
+    End Sub
+
 End Class
