@@ -525,9 +525,9 @@ Module Disaggregator
                 dblRRAggr(0) = Math.Round(dblRR, 1)
                 dblRRAggr(1) = 0
             Case 2
-                ' The scale in slot 0 acts as the switch for Weibull sampling. The shape and scale
-                ' actually used come from slot KE + 10.
-                If Parameter.dblWeibull(1, VK, WL, PK, 0, JZ) <= 0 Or Not bVerteilung Then
+                ' The scale in slot KE + 10 acts as the switch for Weibull sampling, and the shape
+                ' and scale used come from the same slot.
+                If Parameter.dblWeibull(1, VK, WL, PK, KE + 10, JZ) <= 0 Or Not bVerteilung Then
                     'searching appropriate WF1-Class for weibullfunction an getting the shape and shale parameters
                     shtWFK = rndWFK_Alt(rndGen.NextDouble, Parameter.dblWF, VK, WL, PK, KE - 1, JZ)
                     dblWF = rndWF_Alt(rndGen.NextDouble, shtWFK)
@@ -653,17 +653,17 @@ Module Disaggregator
                     ' shtWFK + 1 within the second-share slots 1..7.
                     dblWF = rndWF_Alt(rndGen.NextDouble, shtWFK, dblWF, 7)
                 Else
-                    ' The second share is drawn below 1 - first share and then applied to the
-                    ' remainder dblRR - R1.
+                    ' The second share is drawn below 1 - first share and then applied to dblRR,
+                    ' since calibration stores it as a share of the whole day.
                     dblWF = rndWF(rndGen.NextDouble, Parameter.dblWeibull(0, VK, WL, PK, shtWFK + 1, JZ), Parameter.dblWeibull(1, VK, WL, PK, shtWFK + 1, JZ), dblWF)
                 End If
 
                 'Disaggregating into dblRR and Rest
                 If dblRR <= 0.2 Then
-                    dblRRAggr(1) = Math.Round((dblRR - dblRRAggr(0)) * dblWF, 1)
+                    dblRRAggr(1) = Math.Round(dblRR * dblWF, 1)
                     dblWF = dblRRAggr(1) / dblRR
                 Else
-                    dblDisagg = Math.Round((dblRR - dblRRAggr(0)) * dblWF, 1)
+                    dblDisagg = Math.Round(dblRR * dblWF, 1)
                     If dblDisagg = 0 Then dblDisagg = 0.1
                     ' Above 0.2 this keeps at least 0.1 for the third part.
                     If dblRR - dblRRAggr(0) - dblDisagg < 0.1 Then dblDisagg = Math.Round(dblRR - dblRRAggr(0) - 0.1, 1)

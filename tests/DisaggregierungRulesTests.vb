@@ -56,6 +56,36 @@ Public Class DisaggregierungRulesTests
     End Sub
 
     <Fact>
+    Public Sub stepDisaggBF2_draws_from_the_Weibull_slot_it_tests()
+        ' slot 0 (the day level's first share) fitted, the level's own slot KE + 10 not
+        Dim P As Disaggregator.structParam = newParameter()
+        P.dblDivBF2(2, VK, WL, PK, KE, JZ) = 1
+        P.dblWeibull(0, VK, WL, PK, 0, JZ) = 2 : P.dblWeibull(1, VK, WL, PK, 0, JZ) = 0.4
+        P.dblWeibull(0, VK, WL, PK, KE + 10, JZ) = -9.9 : P.dblWeibull(1, VK, WL, PK, KE + 10, JZ) = -9.9
+
+        Dim dblParts() As Double = Disaggregator.stepDisaggBF2(P, New Random(1), 5.0, VK, WL, PK, KE, JZ, True)
+
+        Assert.DoesNotContain(Double.NaN, dblParts)
+        Assert.Equal(5.0, dblParts.Sum(), 9)
+    End Sub
+
+    <Fact>
+    Public Sub stepDisaggBF3_applies_the_second_share_to_the_whole_day()
+        ' division 3: the first share in class 1, the second share of class 1 in class 3 of 7
+        Dim P As Disaggregator.structParam = newParameter()
+        P.dblDivBF3(3, VK, WL, PK, 0, JZ) = 1
+        P.intWF1KN(VK, WL, PK, JZ) = 7
+        P.dblWF(1, VK, WL, PK, 6, JZ) = 1
+        P.dblWF(3, VK, WL, PK, 1 + 7, JZ) = 1
+        Dim rndGen As New Random(1)
+        For i As Integer = 1 To 50
+            Dim dblParts() As Double = Disaggregator.stepDisaggBF3(P, rndGen, 10.0, VK, WL, PK, 0, JZ, False)
+            Assert.InRange(dblParts(1) / 10.0, 3 / 7 - 0.005, 4 / 7 + 0.005)
+            Assert.Equal(10.0, dblParts.Sum(), 9)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub readStation_takes_the_nearest_station_and_on_equal_distance_the_later_line()
         File.WriteAllText(programPath("Data") & "Stationsliste.txt", "1;A;10;0" & vbCrLf & "2;B;3;4" & vbCrLf & "3;C;-4;3" & vbCrLf & "4;D;6;8" & vbCrLf)
         Dim P As Disaggregator.structParam = newParameter()
