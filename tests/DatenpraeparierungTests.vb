@@ -1,7 +1,7 @@
 Public Class DatenpraeparierungTests
 
     ''' <summary>Writes an hourly file: two header lines, then station;yyyymmdd;h;value.</summary>
-    Friend Shared Function writeHourly(ByVal strName As String, ByVal dtStart As Date, ByVal intDays As Integer, ByVal fnValue As Func(Of Date, Integer, Double)) As String
+    Private Shared Function writeHourly(ByVal strName As String, ByVal dtStart As Date, ByVal intDays As Integer, ByVal fnValue As Func(Of Date, Integer, Double)) As String
         Dim strPath As String = Path.Combine(Path.GetTempPath(), strName & ".txt")
         Using sw As New StreamWriter(strPath)
             sw.WriteLine("Station " & strName)
