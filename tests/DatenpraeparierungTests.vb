@@ -8,7 +8,7 @@ Public Class DatenpraeparierungTests
             sw.WriteLine("Stat;Datum;Stunde;Wert")
             For d As Integer = 0 To intDays - 1
                 For h As Integer = 0 To 23
-                    sw.WriteLine(strName & ";" & dtStart.AddDays(d).ToString("yyyyMMdd") & ";" & h & ";" & fnValue(dtStart.AddDays(d), h).ToString(Globalization.CultureInfo.InvariantCulture))
+                    sw.WriteLine(strName & ";" & dtStart.AddDays(d).ToString("yyyyMMdd") & ";" & h & ";" & CStr(fnValue(dtStart.AddDays(d), h)))
                 Next
             Next
         End Using
@@ -30,7 +30,7 @@ Public Class DatenpraeparierungTests
         ' day 1 from hour 0 with its 16 hours of overlap, day 2 from hour 16, day 3 left out,
         ' day 4 from hour 0 again, day 5 from hour 16
         Assert.Equal("20000601;0;0", strLines(2))
-        Assert.Equal("20000601;10;1.5", strLines(12))
+        Assert.Equal("20000601;10;" & CStr(1.5), strLines(12))
         Assert.Equal("20000602;16;0", strLines(2 + 40))
         Assert.Equal("20000604;0;0", strLines(2 + 64))
         Assert.Equal("20000605;16;0", strLines(2 + 104))
