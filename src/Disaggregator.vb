@@ -146,6 +146,7 @@ Module Disaggregator
         For I = 0 To 1  'SHY and WHY
             'Open file and create StreamReader
             fsParam = streamParam(bRetVal, Parameter.strHSName, CShort(I))
+            If fsParam Is Nothing Then Return False
             srParam = New StreamReader(fsParam)
 
             'reading the parameters

@@ -380,13 +380,13 @@ Module Kalibrator
         Weibullator.initSampleStruct(zwSampleP)
 
         'Pfaddaten aufbereiten
+        Filestream = streamInput(strPath, "_Tage.txt")
+        If Filestream Is Nothing Then Exit Sub
         strStationLong = System.IO.Path.GetFileNameWithoutExtension(strPath)
         ' Drops the five characters "_Tage", e.g. "Station_Tage.txt" gives "Station". This name is
         ' also the column looked up in the daily-value tables.
         strStationLong = Left(strStationLong, Len(strStationLong) - 5)
         strStationShort = strStationLong
-        Filestream = streamInput(strPath, "_Tage.txt")
-        If Filestream Is Nothing Then Exit Sub
         Reader = New StreamReader(Filestream)
 
         ' Laden der Volumenklassengrenzen
