@@ -21,9 +21,18 @@ Public Class OleDbConnection
     Public Sub Open()
         If Not File.Exists(DataSource) Then Throw New OleDbException("Die Datei '" & DataSource & "' wurde nicht gefunden.")
         Sqlite.Open()
-        Using cmdLoad As New SqliteCommand(File.ReadAllText(DataSource), Sqlite)
-            cmdLoad.ExecuteNonQuery()
-        End Using
+        ' Each statement, ending with ';' at the end of a line, runs on its own: handed the whole
+        ' file, SQLite would take each statement from the rest of the text, in a time that grows
+        ' with the square of the file's size.
+        Dim strStatement As String = ""
+        For Each strLine As String In File.ReadLines(DataSource)
+            strStatement &= strLine & vbLf
+            If Not strLine.TrimEnd().EndsWith(";") Then Continue For
+            Using cmdLoad As New SqliteCommand(strStatement, Sqlite)
+                cmdLoad.ExecuteNonQuery()
+            End Using
+            strStatement = ""
+        Next
     End Sub
 
     Public Sub Close()
