@@ -99,6 +99,15 @@ Module Weibullator
             Catch exError
                 MessageBox.Show("Die Inputdatei 'Weibull_Testwerte.txt' ist nicht im Mutterverzeichnis der Anwendung aufzufinden!", _
                     "Datei nicht gefunden", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                objStreamWriter.Close()
+                FS.Close()
+                Exit Sub
+            Catch
+                ' Lese- oder Formatfehler: beide Dateien freigeben und den Fehler weiterreichen
+                If Not FSTest Is Nothing Then FSTest.Close()
+                objStreamWriter.Close()
+                FS.Close()
+                Throw
             End Try
         End If
 
@@ -807,6 +816,9 @@ Module Weibullator
                 dblTIC = dblShape
             ElseIf dblLogTerm < -(Bisect) Then
                 dblTI = dblShape
+            ElseIf Double.IsNaN(dblLogTerm) Then
+                ' the logarithm of a zero value makes the term NaN, which counts as no convergence
+                Exit Do
             Else
                 ' Example: values 1 and 2 with shape 1 give scale (3 / 2)^1 = 1.5.
                 dblScale = (dblQ1 / (dblX.GetUpperBound(0) + 1)) ^ (1 / dblShape)

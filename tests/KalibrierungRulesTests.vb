@@ -38,6 +38,9 @@ Public Class KalibrierungRulesTests
         Assert.False(Weibullator.WeibullML({0.5, 0.5, 0.5}, dblShape, dblScale))
         Assert.Equal(-9.9, dblShape)
         Assert.Equal(-9.9, dblScale)
+        ' a share rounded to zero has no logarithm
+        Assert.False(Weibullator.WeibullML({0.0, 0.3, 0.6}, dblShape, dblScale))
+        Assert.Equal(-9.9, dblScale)
     End Sub
 
     <Fact>
