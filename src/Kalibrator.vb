@@ -277,6 +277,7 @@ Module Kalibrator
             FilestreamOutput.Flush()
 
             ' Zwischendatei erneut lesen
+            streamReader.Close()
             Filestream = FilestreamOutput
             Filestream.Position = 0
             streamReader = New StreamReader(Filestream)
@@ -391,6 +392,7 @@ Module Kalibrator
 
         ' Laden der Volumenklassengrenzen
         dblBorders = calcVolumeClassBorder(Reader, strStationShort, bWLSpec)
+        If dblBorders Is Nothing Then Reader.Close() : Exit Sub
         Filestream.Position = 0
         Reader = New StreamReader(Filestream)
 
@@ -401,7 +403,7 @@ Module Kalibrator
             dtMax = getWLMaxDate(conWetterlage, "max")
             dtMin = getWLMaxDate(conWetterlage, "min")
             ' The default Date value is the failure marker of getWLMaxDate.
-            If dtMax = #12:00:00 AM# Or dtMin = #12:00:00 AM# Then Exit Sub
+            If dtMax = #12:00:00 AM# Or dtMin = #12:00:00 AM# Then Reader.Close() : conWetterlage.Close() : Exit Sub
         End If
 
         conTGW = connectDB(strConstDBTGW)
@@ -465,6 +467,8 @@ Module Kalibrator
                 MessageBox.Show("Der Beginn des Tages " & dtSD.ToString & " der reduzierten Zeitreihe entsprechen nicht der erwarteten Uhrzeit!" & ControlChars.CrLf & _
                     "Ein Tag der reduzierten Zeitreihe beginnt um 0 Uhr und endet 15 Uhr des Folgetages (8 Stunden Vor- und Nachlauf).", _
                     "Eingabefehler", MessageBoxButtons.OK, MessageBoxIcon.Stop)
+                Reader.Close() : conTGW.Close()
+                If bWLSpec Then conWetterlage.Close()
                 Exit Sub
             End If
 
@@ -482,6 +486,8 @@ Module Kalibrator
                 Else
                     MessageBox.Show("Die Stunden entsprechen nicht der erwarteten Abfolge!" & ControlChars.CrLf & _
                          "Ordnen Sie die Zeitreihe.", "Eingabefehler", MessageBoxButtons.OK, MessageBoxIcon.Stop)
+                    Reader.Close() : conTGW.Close()
+                    If bWLSpec Then conWetterlage.Close()
                     Exit Sub
                 End If
             Next i
@@ -1280,6 +1286,7 @@ ran:            If lngWL <> 999 Then
         If bWLSpec Then
             conWet.Close()
         End If
+        con.Close()
         ' Each mean is the sum divided by the count, rounded to 0.1, e.g. 1.2, 2.0 and 3.1 give
         ' 2.1. Classes without samples get 99, so any volume up to 99 falls into class 0 there.
         For lngJB = 0 To 3
@@ -1302,6 +1309,8 @@ ran:            If lngWL <> 999 Then
         calcVolumeClassBorder = traklaz
         Exit Function
 ran:
+        If bWLSpec Then conWet.Close()
+        If Not con Is Nothing Then con.Close()
         calcVolumeClassBorder = Nothing
 
     End Function
