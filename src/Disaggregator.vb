@@ -77,7 +77,8 @@ Module Disaggregator
         If (String.Compare(strSzenario, "kein Szenario") = 0) Then strSzenario = Nothing
 
         'loading input file and extracting start date
-        fsInput = New FileStream(strPath, FileMode.Open)
+        fsInput = streamInput(strPath)
+        If fsInput Is Nothing Then Exit Sub
         srInput = New StreamReader(fsInput)
         arrLine = Split(srInput.ReadLine, ";")
         srInput.Close()
@@ -273,7 +274,7 @@ Module Disaggregator
             strBedingung = "min"
             dtWLStart = getWLMaxDate(connDB, strBedingung, strSzenarioPath)
             ' A bound equal to the default Date value aborts the run.
-            If dtWLEnd = #12:00:00 AM# Or dtWLStart = #12:00:00 AM# Then Return False
+            If dtWLEnd = #12:00:00 AM# Or dtWLStart = #12:00:00 AM# Then connDB.Close() : Return False
         End If
 
         Dim KE As Integer
@@ -437,6 +438,7 @@ Module Disaggregator
             msRR = Nothing
         Next KE
 
+        If bScenario Then connDB.Close()
         Return True
     End Function
 
@@ -1095,6 +1097,7 @@ Module Disaggregator
 
         Parameter.intHSID = HSNr(intMinRow)
         Parameter.strHSName = strHSName(intMinRow)
+        sr.Close()
 
         readStation = True
     End Function

@@ -20,11 +20,16 @@ Public Class frmControl
         txtPathTGW.Text = Kalibrator.getFile("Inputdaten", 1)
     End Sub
     Private Sub cmdDisAgg_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDisAgg.Click
+        Dim dblRW, dblHW As Double
         Me.FormularStatus(False)
-        ' Double.Parse follows the current culture, so the coordinates must use the system's
+        ' Double.TryParse follows the current culture, so the coordinates must use the system's
         ' number format. The scenario is passed as the visible combo box text, e.g. "kein
         ' Szenario".
-        Disaggregator.Start(Me.txtStatName.Text, Double.Parse(Me.txtRW.Text), Double.Parse(Me.txtHW.Text), Me.txtPathTGW.Text, Me.cmbScenario.Text, Me.chkWeibull.Checked, Me.chkDisaggOut.Checked, "1")
+        If Double.TryParse(Me.txtRW.Text, dblRW) And Double.TryParse(Me.txtHW.Text, dblHW) Then
+            Disaggregator.Start(Me.txtStatName.Text, dblRW, dblHW, Me.txtPathTGW.Text, Me.cmbScenario.Text, Me.chkWeibull.Checked, Me.chkDisaggOut.Checked, "1")
+        Else
+            MessageBox.Show("RW und HW müssen Zahlen im Zahlenformat des Systems sein!", "Eingabefehler", MessageBoxButtons.OK, MessageBoxIcon.Stop)
+        End If
         Me.FormularStatus(True)
     End Sub
     Private Sub FormularStatus(ByRef bStatus As Boolean)
