@@ -230,14 +230,12 @@ Module Weibullator
         Dim objStreamReaderWFBF2 As IO.StreamReader, objStreamReaderWFBF3 As IO.StreamReader
         Dim arrData() As String, strTemp As String
         Dim objStreamWriter As IO.StreamWriter
-        Dim intPKMax As Integer
+        Dim intWLMax As Integer
         Dim intVK As Integer, intPK As Integer, intJZ As Integer, intWL As Integer
-        Dim intIndexWF3 As Integer, intClassNoWF1 As Integer, intWF2Value As Integer
         Dim dblWeib(,) As Double
         Dim objWF2Result(,) As Double
         Dim intI As Integer
-        Dim i As Integer, j As Integer, k As Integer, l As Integer, m As Integer, n As Integer, p As Integer
-        Dim q As Integer, r As Integer
+        Dim i As Integer, j As Integer, k As Integer
 
         'Aufbereitung der Bestimmungsstichproben------------------------------------------
         'Aus der strukturierten Stichprobe werden Bestimmungs- und Anpassungsstichprobe extrahiert.
@@ -245,14 +243,14 @@ Module Weibullator
 
         'schreibt die Werte der Bestimmungsstichprobe in ein MemoryStream und in Dateien
         If bWLSpec Then
-            intPKMax = 7
+            intWLMax = 7
         Else
-            intPKMax = 0
+            intWLMax = 0
         End If
-        appendWFBF3(sbWFBF3, Sample, intPKMax)  'Bestimmungsstichprobe 1 aufbereiten
-        appendWFBF2(sbWFBF2, Sample.varWFKE2, intPKMax) 'Bestimmungsstichprobe 2 aufbereiten
-        appendWFBF2(sbWFBF2, Sample.varWFKE3, intPKMax) '  "
-        appendWFBF2(sbWFBF2, Sample.varWFKE4, intPKMax) '  "
+        appendWFBF3(sbWFBF3, Sample, intWLMax)  'Bestimmungsstichprobe 1 aufbereiten
+        appendWFBF2(sbWFBF2, Sample.varWFKE2, intWLMax) 'Bestimmungsstichprobe 2 aufbereiten
+        appendWFBF2(sbWFBF2, Sample.varWFKE3, intWLMax) '  "
+        appendWFBF2(sbWFBF2, Sample.varWFKE4, intWLMax) '  "
 
         'Schreibt die Werte der Bestimmungsstichprobe 1 in ein MemoryStream
         msWFBF2 = New IO.MemoryStream
@@ -264,7 +262,7 @@ Module Weibullator
         objStreamWriter.Flush()
 
         'in die Datei
-        FS = New IO.FileStream(getDirectory("\Logs\") & "WF_Stichprobe_BF2.txt", IO.FileMode.Create)
+        FS = New IO.FileStream(getDirectory(strConstPathLogs) & "WF_Stichprobe_BF2.txt", IO.FileMode.Create)
         objStreamWriter = New IO.StreamWriter(FS)
         objStreamWriter.Write(sbWFBF2.ToString)
         objStreamWriter.Flush()
@@ -275,7 +273,7 @@ Module Weibullator
         objStreamWriter.Flush()
 
         'in die Datei
-        FS = New IO.FileStream(getDirectory("\Logs\") & "WF_Stichprobe_BF3.txt", IO.FileMode.Create)
+        FS = New IO.FileStream(getDirectory(strConstPathLogs) & "WF_Stichprobe_BF3.txt", IO.FileMode.Create)
         objStreamWriter = New IO.StreamWriter(FS)
         objStreamWriter.Write(sbWFBF3.ToString)
         objStreamWriter.Flush()
@@ -302,15 +300,15 @@ Module Weibullator
         'Zunächst WF3 einlesen und stichprobe erstellen, dann WF2 spliten und analysieren, anschließend
         'Erste/Folgewartezeiten einlesen, spliten, analysieren
 
-        ReDim dblWeib(224 * (intPKMax + 1) - 1, 1)
+        ReDim dblWeib(224 * (intWLMax + 1) - 1, 1)
 
         ' dblWeib above gets 14 rows per loop combination: the pooled first strokes, seven charge
         ' classes, the DIV4, DIV5 and DIV6 lines, and three rows for the BF2 samples. 2 * 2 * 4 =
-        ' 16 combinations per intWL value give 224 rows, so intPKMax = 7 gives 1792 rows and
-        ' intPKMax = 0 gives 224.
+        ' 16 combinations per intWL value give 224 rows, so intWLMax = 7 gives 1792 rows and
+        ' intWLMax = 0 gives 224.
         For intJZ = 0 To 1
             For intVK = 0 To 1
-                For intWL = 0 To intPKMax
+                For intWL = 0 To intWLMax
                     For intPK = 0 To 3
                         ' The reads in this loop must follow the line layout written by
                         ' appendWFBF3: value line, partner line, then the DIV4, DIV5 and DIV6
@@ -384,17 +382,15 @@ Module Weibullator
 
         ' intI 1 to 3 follows the three appendWFBF2 calls for varWFKE2, varWFKE3 and varWFKE4.
         For intI = 1 To 3
-            For intVK = 0 To 1
-                For intPK = 0 To 1
-                    For intJZ = 0 To intPKMax
-                        For l = 0 To 3
+            For intJZ = 0 To 1
+                For intVK = 0 To 1
+                    For intWL = 0 To intWLMax
+                        For intPK = 0 To 3
                             ' Rows 11 to 13 of each 14-row block are the three slots skipped by
                             ' intNWF + 4 above. The block number follows the order of the first
-                            ' loop: intVK here takes the place of intJZ there, intPK of intVK,
-                            ' intJZ of intWL and l of intPK. Example with intPKMax = 0: intVK = 0,
-                            ' intPK = 1, intJZ = 0, l = 2 and intI = 1 give (2 + 4) * 14 + 11 =
-                            ' 95.
-                            intNWF = ((l + (intJZ * 4)) + (intPK * (intPKMax * 4 + 4)) + (intVK * 2 * (intPKMax * 4 + 4))) * 14 + intI + 10 'wegen der DUMP-Werte 10
+                            ' loop. Example with intWLMax = 0: intJZ = 0, intVK = 1, intWL = 0,
+                            ' intPK = 2 and intI = 1 give (2 + 4) * 14 + 11 = 95.
+                            intNWF = ((intPK + (intWL * 4)) + (intVK * (intWLMax * 4 + 4)) + (intJZ * 2 * (intWLMax * 4 + 4))) * 14 + intI + 10 'wegen der DUMP-Werte 10
                             dblResult = calcWeibull(objStreamReaderWFBF2)
                             dblWeib(intNWF, 0) = dblResult(0)
                             dblWeib(intNWF, 1) = dblResult(1)
@@ -426,27 +422,25 @@ Module Weibullator
         'Die wv3er nicht getrennt von den Einzelerstschlagswartezeiten betrachten, da sie sich nicht unterscheiden.
         'Ansonsten vgl. appendWFBF2
 
-        Dim i As Integer, j As Integer, jz As Integer, VK As Integer
+        Dim WL As Integer, PK As Integer, VK As Integer, JZ As Integer
         Dim strTemp As System.Text.StringBuilder
-        Dim intIndexWF3 As Integer, intI As Integer, intJ As Integer, intK As Integer, intL As Integer
-        Dim intM As Integer, intN As Integer
+        Dim intI As Integer, intJ As Integer, intK As Integer
 
         ' Writes five lines per combination: the varWF1KE1 values, the varWF2KE1 values of the
         ' same entries in the same order, then the DIV4, DIV5 and DIV6 values, followed by a blank
-        ' line. Each value of i ends with one more blank line. VK is matched against row 4 and jz
-        ' against row 1.
-        For VK = 0 To 1
-            For jz = 0 To 1
-                For i = 0 To WLMax
-                    For j = 0 To 3
+        ' line. Each value of WL ends with one more blank line.
+        For JZ = 0 To 1
+            For VK = 0 To 1
+                For WL = 0 To WLMax
+                    For PK = 0 To 3
                         strTemp = New Text.StringBuilder
                         For intI = 0 To Sample.varWF1KE1.GetUpperBound(1)
                             ' The test on row 0 also skips the zero placeholder column left by
                             ' initSampleStruct.
-                            If Sample.varWF1KE1(4, intI) = VK _
-                            AndAlso Sample.varWF1KE1(1, intI) = jz _
-                            AndAlso Sample.varWF1KE1(2, intI) = i _
-                            AndAlso Sample.varWF1KE1(3, intI) = j _
+                            If Sample.varWF1KE1(4, intI) = JZ _
+                            AndAlso Sample.varWF1KE1(1, intI) = VK _
+                            AndAlso Sample.varWF1KE1(2, intI) = WL _
+                            AndAlso Sample.varWF1KE1(3, intI) = PK _
                             AndAlso Sample.varWF1KE1(0, intI) <> 0 Then
                                 objStringBuilderWF1.Append(CStr(Sample.varWF1KE1(0, intI)) & ";")
                                 strTemp.Append(CStr(Sample.varWF2KE1(intI)) & ";")
@@ -461,10 +455,10 @@ Module Weibullator
 
                         strTemp = New Text.StringBuilder
                         For intI = 0 To Sample.varWFKE1DIV4.GetUpperBound(1)
-                            If Sample.varWFKE1DIV4(4, intI) = VK _
-                            AndAlso Sample.varWFKE1DIV4(1, intI) = jz _
-                            AndAlso Sample.varWFKE1DIV4(2, intI) = i _
-                            AndAlso Sample.varWFKE1DIV4(3, intI) = j _
+                            If Sample.varWFKE1DIV4(4, intI) = JZ _
+                            AndAlso Sample.varWFKE1DIV4(1, intI) = VK _
+                            AndAlso Sample.varWFKE1DIV4(2, intI) = WL _
+                            AndAlso Sample.varWFKE1DIV4(3, intI) = PK _
                             AndAlso Sample.varWFKE1DIV4(0, intI) <> 0 Then
                                 strTemp.Append(CStr(Sample.varWFKE1DIV4(0, intI)) & ";")
                             End If
@@ -476,10 +470,10 @@ Module Weibullator
 
                         strTemp = New Text.StringBuilder
                         For intJ = 0 To Sample.varWFKE1DIV5.GetUpperBound(1)
-                            If Sample.varWFKE1DIV5(4, intJ) = VK _
-                            AndAlso Sample.varWFKE1DIV5(1, intJ) = jz _
-                            AndAlso Sample.varWFKE1DIV5(2, intJ) = i _
-                            AndAlso Sample.varWFKE1DIV5(3, intJ) = j _
+                            If Sample.varWFKE1DIV5(4, intJ) = JZ _
+                            AndAlso Sample.varWFKE1DIV5(1, intJ) = VK _
+                            AndAlso Sample.varWFKE1DIV5(2, intJ) = WL _
+                            AndAlso Sample.varWFKE1DIV5(3, intJ) = PK _
                             AndAlso Sample.varWFKE1DIV5(0, intJ) <> 0 Then
                                 strTemp.Append(CStr(Sample.varWFKE1DIV5(0, intJ)) & ";")
                             End If
@@ -491,10 +485,10 @@ Module Weibullator
 
                         strTemp = New Text.StringBuilder
                         For intK = 0 To Sample.varWFKE1DIV6.GetUpperBound(1)
-                            If Sample.varWFKE1DIV6(4, intK) = VK _
-                            AndAlso Sample.varWFKE1DIV6(1, intK) = jz _
-                            AndAlso Sample.varWFKE1DIV6(2, intK) = i _
-                            AndAlso Sample.varWFKE1DIV6(3, intK) = j _
+                            If Sample.varWFKE1DIV6(4, intK) = JZ _
+                            AndAlso Sample.varWFKE1DIV6(1, intK) = VK _
+                            AndAlso Sample.varWFKE1DIV6(2, intK) = WL _
+                            AndAlso Sample.varWFKE1DIV6(3, intK) = PK _
                             AndAlso Sample.varWFKE1DIV6(0, intK) <> 0 Then
                                 strTemp.Append(CStr(Sample.varWFKE1DIV6(0, intK)) & ";")
                             End If
@@ -533,22 +527,21 @@ Module Weibullator
         'Hier werden die Zeitreihen nur für 1. Wolke->Erde und 2. Erde->Wolke zusammengestellt.
         'Abgespeichert werden: 5 ([JZ]) Reihen à 32 ([VK]+[WL]+[PK]) Werte
 
-        Dim i As Integer, j As Integer, jz As Integer, VK As Integer
-        Dim int As Integer, temp As String
-        Dim intIndexWF3 As Integer, intI As Integer, intJ As Integer
+        Dim WL As Integer, PK As Integer, VK As Integer, JZ As Integer
+        Dim intI As Integer
 
         ' For each combination of row 4, row 1 and row 2 values this writes four lines, one per
         ' row 3 value 0 to 3, then a blank line. The whole call ends with one more blank line, and
         ' analyseWFSample reads three such blocks in call order.
-        For VK = 0 To 1
-            For jz = 0 To 1
-                For i = 0 To WLMax
-                    For j = 0 To 3
+        For JZ = 0 To 1
+            For VK = 0 To 1
+                For WL = 0 To WLMax
+                    For PK = 0 To 3
                         For intI = 0 To varWF.GetUpperBound(1)
-                            If varWF(4, intI) = VK _
-                            AndAlso varWF(1, intI) = jz _
-                            AndAlso varWF(2, intI) = i _
-                            AndAlso varWF(3, intI) = j _
+                            If varWF(4, intI) = JZ _
+                            AndAlso varWF(1, intI) = VK _
+                            AndAlso varWF(2, intI) = WL _
+                            AndAlso varWF(3, intI) = PK _
                             AndAlso varWF(0, intI) <> 0 Then
                                 objStringBuilder.Append(CStr(varWF(0, intI)) & ";")
                             End If
@@ -573,7 +566,7 @@ Module Weibullator
         'Berechnet die Parameter und gibt bei Konvergenz dblShape und dblScale zurück, falls nicht konvergiert wurde, 
         'gibt die Funktion zwei -9.9 zurück
 
-        Dim temp As Double = 0, result As Double = 0, dblResult(1) As Double, strTemp As String
+        Dim dblShape As Double = 0, dblScale As Double = 0, dblResult(1) As Double, strTemp As String
         Dim arrTemp() As String, i As Integer
 
         strTemp = srInput.ReadLine()
@@ -584,9 +577,9 @@ Module Weibullator
                 dblWF(i) = Math.Round(Double.Parse(arrTemp(i)), 3)
             Next
 
-            If WeibullML(dblWF, temp, result) Then
-                dblResult(0) = temp
-                dblResult(1) = result
+            If WeibullML(dblWF, dblShape, dblScale) Then
+                dblResult(0) = dblShape
+                dblResult(1) = dblScale
             Else
                 dblResult(0) = -9.9
                 dblResult(1) = -9.9
@@ -611,7 +604,6 @@ Module Weibullator
         'Berechnet als für jede der Klassen die Weibullparameter
 
         Dim lngI As Integer, intKMax As Integer, objResult(,) As Double, dblShape As Double, dblScale As Double
-        Dim intKN As Integer   'Anzahl der Zählerklassen der Erstschlagsmessdaten
         Dim intKPos As Integer 'KPos gibt die Klassennummer an, in die der Wert für das neue Wolke-Erde-Signal eingeordnet wird.
         Dim intK As Short
         Dim i As Integer, j As Integer, w As Integer
@@ -708,7 +700,7 @@ Module Weibullator
 
         Dim lngI As Integer 'Index für Schleifen
         Dim lngN As Integer  'Index für die Werte im Strom-Array
-        Dim lngKN As Integer, lngKMax As Integer 'Anzahl der Klassen des Zeitreihe aus der Stromstärkezeitreihe
+        Dim lngKN As Integer, lngKPos As Integer 'Anzahl der Klassen des Zeitreihe aus der Stromstärkezeitreihe
         Dim blnContinue As Boolean
         Dim lngZ() As Integer
         Dim lngK As Integer
@@ -746,12 +738,12 @@ Module Weibullator
                     ' A value goes into the first class k with value < k / lngKN. Example with 7
                     ' classes: 0.5 < 4/7 = 0.571, so it lands in class 4.
                     If dblWert(lngI) < (lngK / lngKN) Then
-                        lngKMax = lngK
+                        lngKPos = lngK
                         Exit For
                     End If
                 Next lngK
-                dblValues(lngI) = lngKMax
-                lngZ(lngKMax - 1) = lngZ(lngKMax - 1) + 1
+                dblValues(lngI) = lngKPos
+                lngZ(lngKPos - 1) = lngZ(lngKPos - 1) + 1
             Next lngI
 
             'alle Klassenzählerstände sind größer Null
@@ -780,42 +772,42 @@ Module Weibullator
         'ML-Methode. Rechnet mit dblLogTerm0 und BisLog, um zu vermeiden, dass dauernd bei
         'der Berechnung der Log-Funktion die 0 auftritt, was zu Fehlern bei der Berechnung führt.
 
-        Dim intIter As Integer, intT2 As Integer, dblTI As Double, dblTIC As Double
-        Dim i As Integer, dblTC As Double, dblQ1 As Double, dblQ2 As Double, dblQ3 As Double
-        Dim dblLogTerm As Double, Bisect As Double
+        Dim intIter As Integer, intIterMax As Integer, dblLower As Double, dblUpper As Double
+        Dim i As Integer, dblSumLog As Double, dblQ1 As Double, dblQ2 As Double, dblQ3 As Double
+        Dim dblLogTerm As Double, dblTolerance As Double
 
         intIter = 0
         ' The interval halves on each pass, so after 20 passes it is 100 / 2^20, about 0.0001,
         ' wide. Success, however, is decided only by the 0.01 bound on the equation.
-        intT2 = 20   'Anzahl der Iterationen
+        intIterMax = 20   'Anzahl der Iterationen
         i = 0
-        dblTI = 0
-        dblTIC = 100
-        Bisect = 0.01
-        dblTC = 0
+        dblLower = 0
+        dblUpper = 100
+        dblTolerance = 0.01
+        dblSumLog = 0
         ' The sum of logarithms does not depend on the shape, so it is computed once before the
         ' loop.
         For i = 0 To dblX.GetUpperBound(0)
-            dblTC = dblTC + Math.Log(dblX(i))
+            dblSumLog = dblSumLog + Math.Log(dblX(i))
         Next i
 
         'Bisektionsverfahren
-        Do While intIter < intT2
+        Do While intIter < intIterMax
             dblQ1 = 0
             dblQ2 = 0
-            dblShape = (dblTI + dblTIC) / 2
+            dblShape = (dblLower + dblUpper) / 2
             For i = 0 To dblX.GetUpperBound(0)
                 dblQ3 = (dblX(i) ^ dblShape)
                 dblQ1 = dblQ1 + dblQ3
                 dblQ2 = dblQ2 + dblQ3 * Math.Log(dblX(i))
             Next i
-            dblLogTerm = dblQ2 / dblQ1 - dblTC / (dblX.GetUpperBound(0) + 1) - 1 / dblShape
+            dblLogTerm = dblQ2 / dblQ1 - dblSumLog / (dblX.GetUpperBound(0) + 1) - 1 / dblShape
             ' The left side grows with the shape, so a positive value means the trial shape is too
             ' large and the upper bound moves down. The first pass tests 50, the second 25 or 75.
-            If dblLogTerm > Bisect Then
-                dblTIC = dblShape
-            ElseIf dblLogTerm < -(Bisect) Then
-                dblTI = dblShape
+            If dblLogTerm > dblTolerance Then
+                dblUpper = dblShape
+            ElseIf dblLogTerm < -(dblTolerance) Then
+                dblLower = dblShape
             ElseIf Double.IsNaN(dblLogTerm) Then
                 ' the logarithm of a zero value makes the term NaN, which counts as no convergence
                 Exit Do
