@@ -74,9 +74,9 @@ Module Kalibrator
     Public Sub importSeries(ByVal strPath As String)
         ' Ermitteln des Dateinamens (ohne Erweiterung!)
         Dim strDateiname As String = Path.GetFileNameWithoutExtension(strPath)
-        Dim lastDay, Day, i, lastHour, lngJump, lngLength, lngDays As Integer
+        Dim lngDate, lngIndex, lngBreaks, lastHour, lngHour, lngPeek, lngDays As Integer
         Dim lngMaxGap As Long
-        Dim bFlagNew, bFlagWet, bFlagDry, bFlagExcess As Boolean
+        Dim bFlagNew, bFlagWet, bFlagRestart, bFlagExcess As Boolean
         Dim dtSD, dtED, dtGapStart, dtGapEnd As Date
         Dim DateC As Date
         Dim NYear, NMonth, NDay As Integer
@@ -87,17 +87,17 @@ Module Kalibrator
         Dim streamWriter As StreamWriter
         Dim Filestream, FilestreamOutput As FileStream
         Dim Input() As String
-        Dim DateiEnd, strPathTemp As String
+        Dim strTemp, strBuffer As String
 
         ' Feldarray mit der erwarteten Stundenfolge eines Tages
-        Dim AIDC() As Integer = {0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12, 13, 14, 15, 16, 17, 18, 19, 20, 21, 22, 23, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12, 13, 14, 15}
-        Dim AWerteC(39) As Integer
+        Dim AStunden() As Integer = {0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12, 13, 14, 15, 16, 17, 18, 19, 20, 21, 22, 23, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12, 13, 14, 15}
+        Dim ADatum(39) As Integer
         Dim ValuesC(39) As Double
 
         'StromReader aufsetzen auf Quelldatei
         bFlagNew = True
         bFlagWet = False
-        bFlagDry = False
+        bFlagRestart = False
         bFlagExcess = False
         Filestream = streamInput(strPath, ".txt")
         If Filestream Is Nothing Then Exit Sub
@@ -106,10 +106,10 @@ Module Kalibrator
         ' StromReader aufsetzen auf TemporäreDatei
         strPath = getDirectory(strConstPathDays)
         ' die Zwischendatei ist beim Close des Writers bereits gelöscht
-        DateiEnd = strPath & strDateiname & "_Temp.txt"
+        strTemp = strPath & strDateiname & "_Temp.txt"
         ' The intermediate file uses DeleteOnClose and vanishes when its stream is closed. It is
         ' therefore read back through the same stream further down instead of being reopened.
-        FilestreamOutput = File.Create(DateiEnd, 8, FileOptions.DeleteOnClose)
+        FilestreamOutput = File.Create(strTemp, 8, FileOptions.DeleteOnClose)
         streamWriter = New StreamWriter(FilestreamOutput)
         ' damit der Inhalt auch sofort geflusht wird: 
         ' Ohne diese Anweisung kann es vorkommen, dass der Inhalt nicht gleich in die Datei geschrieben wird -> Fehler
@@ -131,45 +131,45 @@ Module Kalibrator
 
         Try
             ' Alle Zeilen auslesen, bis zum Dateiende
-            lngJump = CInt(Input(lngLength2 - 2))
+            lngHour = CInt(Input(lngLength2 - 2))
             Do ' genau einen Tag durchlaufen
                 If bFlagNew Then
                     ' After a break, lines are skipped until one with hour 0, because a new run
                     ' must start with a complete day.
-                    Do Until lngJump = 0 Or streamReader.Peek = -1
+                    Do Until lngHour = 0 Or streamReader.Peek = -1
                         Input = Split(streamReader.ReadLine, ";")
-                        lngJump = CInt(Input(lngLength2 - 2))
+                        lngHour = CInt(Input(lngLength2 - 2))
                     Loop
                 End If
-                lastDay = CInt(Input(lngLength2 - 3))
+                lngDate = CInt(Input(lngLength2 - 3))
                 ' Tag auflösen
-                NYear = lastDay \ 10000
-                NMonth = (lastDay - NYear * 10000) \ 100
-                NDay = lastDay - (NYear * 10000) - (NMonth * 100)
+                NYear = lngDate \ 10000
+                NMonth = (lngDate - NYear * 10000) \ 100
+                NDay = lngDate - (NYear * 10000) - (NMonth * 100)
                 dtSD = DateSerial(NYear, NMonth, NDay)
                 If bFlagNew Then
                     dtED = dtSD
                 End If
 
                 'Stundenwerte eines Tages einlesen
-                For Day = lastHour To 39
+                For lngIndex = lastHour To 39
                     VD = Math.Round(Double.Parse(Input(lngLength2 - 1)), 1)
 
-                    If lngJump = AIDC(Day) Then 'Ist die Reihenfolge wie sie sein soll?
+                    If lngHour = AStunden(lngIndex) Then 'Ist die Reihenfolge wie sie sein soll?
                         'Gleich die Werte aufbereiten, um einen zweiten Durchlauf zu sparen
-                        AWerteC(Day) = lastDay
-                        ValuesC(Day) = VD
+                        ADatum(lngIndex) = lngDate
+                        ValuesC(lngIndex) = VD
                         bFlagNew = False
 
                         ' Überprüfe die auftretenden Lücken im Vorlauf
                         ' bei Auftreten von -9.9 (Lücke) muss im selben Abschnitt Niederschlag vorhanden sein, um den Tag aufnehmen zu können
-                        If Day < 7 Then
+                        If lngIndex < 7 Then
                             If VD > 0 Then bFlagWet = True
                             If VD = -9.9 Then bFlagExcess = True
                             ' The pre-run is judged in two blocks, indices 0-3 and 4-6. A block
                             ' containing a gap (-9.9) but no rain discards the day. The flags are
                             ' reset after each block.
-                            If Day = 3 Or Day = 6 Then
+                            If lngIndex = 3 Or lngIndex = 6 Then
                                 If bFlagExcess Then
                                     If bFlagWet Then
                                         bFlagNew = False
@@ -182,21 +182,21 @@ Module Kalibrator
                             End If
                         End If
                         ' Im Kernzeitraum führt jede Lücke zum Verwerfen des Tages
-                        If Day >= 7 And Day <= 32 Then
+                        If lngIndex >= 7 And lngIndex <= 32 Then
                             If VD = -9.9 Then bFlagNew = True
                         End If
                         ' Überprüfe die auftretenden Lücken im Nachlauf
-                        If Day > 32 Then
+                        If lngIndex > 32 Then
                             If VD > 0 Then bFlagWet = True
                             If VD = -9.9 Then bFlagExcess = True
                             ' Post-run blocks end at indices 35 and 39. A block with a gap but
-                            ' also rain keeps the day and sets bFlagDry, so the next day starts
+                            ' also rain keeps the day and sets bFlagRestart, so the next day starts
                             ' again at hour 0 and does not reuse this incomplete overlap.
-                            If Day = 35 Or Day = 39 Then
+                            If lngIndex = 35 Or lngIndex = 39 Then
                                 If bFlagExcess Then
                                     If bFlagWet Then
                                         bFlagNew = False
-                                        bFlagDry = True
+                                        bFlagRestart = True
                                     Else
                                         bFlagNew = True
                                     End If
@@ -211,28 +211,28 @@ Module Kalibrator
                     End If
 
                     ' Nächste Zeile einlesen
-                    If lngLength <> -1 Then
+                    If lngPeek <> -1 Then
                         Input = Split(streamReader.ReadLine, ";")
-                        lastDay = CInt(Input(lngLength2 - 3))
-                        lngJump = CInt(Input(lngLength2 - 2))
+                        lngDate = CInt(Input(lngLength2 - 3))
+                        lngHour = CInt(Input(lngLength2 - 2))
                     Else
                         bFlagNew = True
                     End If
                     ' Peek is taken after the read, so the next pass knows whether a line is left.
                     ' Reaching the end closes the day with bFlagNew.
-                    lngLength = streamReader.Peek
+                    lngPeek = streamReader.Peek
                     'Tag nicht durchlaufen, Schleife verlassen
                     If bFlagNew Then
                         'Lücke zählen
-                        i = i + 1
+                        lngBreaks = lngBreaks + 1
                         Exit For
                     End If
-                Next Day
+                Next lngIndex
 
                 'Tag auflösen
-                NYear = lastDay \ 10000
-                NMonth = (lastDay - NYear * 10000) \ 100
-                NDay = lastDay - (NYear * 10000) - (NMonth * 100)
+                NYear = lngDate \ 10000
+                NMonth = (lngDate - NYear * 10000) \ 100
+                NDay = lngDate - (NYear * 10000) - (NMonth * 100)
                 DateC = DateSerial(NYear, NMonth, NDay)
 
                 'Überprüfen, ob die Folge mit dem nächsten Tag weitergeht
@@ -249,21 +249,21 @@ Module Kalibrator
                         lngMaxGap = DateDiff("d", dtGapStart, dtGapEnd)
                     End If
 
-                    streamWriter.Write(strPathTemp)
-                    strPathTemp = Nothing
+                    streamWriter.Write(strBuffer)
+                    strBuffer = Nothing
                     ' After any break the next accepted day must be complete from hour 0, because
                     ' no previous day can supply the overlap.
                     lastHour = 0
                 Else
                     'String zum Schreiben in Datei zusammensetzen                        
-                    For Day = lastHour To 39
-                        ' Good days are buffered in strPathTemp and written only when the run
+                    For lngIndex = lastHour To 39
+                        ' Good days are buffered in strBuffer and written only when the run
                         ' ends.
-                        strPathTemp = strPathTemp & AWerteC(Day) & ";" & AIDC(Day) & ";" & ValuesC(Day) & ControlChars.CrLf
-                    Next Day
+                        strBuffer = strBuffer & ADatum(lngIndex) & ";" & AStunden(lngIndex) & ";" & ValuesC(lngIndex) & ControlChars.CrLf
+                    Next lngIndex
                     lngDays = lngDays + 1
-                    If bFlagDry Then ' Lückenhafter Nachlauf mit Niederschlag: der Folgetag beginnt wieder um 0 Uhr
-                        bFlagDry = False
+                    If bFlagRestart Then ' Lückenhafter Nachlauf mit Niederschlag: der Folgetag beginnt wieder um 0 Uhr
+                        bFlagRestart = False
                         lastHour = 0
                     Else
                         'Die Abfolge der gewünschten Stunden ist fehlerlos erkannt worden -> lastHour-Verschiebung
@@ -272,8 +272,8 @@ Module Kalibrator
                 End If
             Loop Until streamReader.Peek = -1
 
-            streamWriter.Write(strPathTemp)
-            strPathTemp = Nothing
+            streamWriter.Write(strBuffer)
+            strBuffer = Nothing
             FilestreamOutput.Flush()
 
             ' Zwischendatei erneut lesen
@@ -288,12 +288,12 @@ Module Kalibrator
             streamWriter = New StreamWriter(FilestreamOutput)
 
             'Kopfdaten neu zusammenbauen
-            DateiEnd = Format(dtGapStart, "dd.MM.yyyy") & ";" & Format(dtGapEnd, "dd.MM.yyyy") & ";" & CStr(lngMaxGap) & ";" & CStr(lngDays) & ";" & CStr(i) & ControlChars.CrLf
-            streamWriter.WriteLine(DateiEnd)
+            strTemp = Format(dtGapStart, "dd.MM.yyyy") & ";" & Format(dtGapEnd, "dd.MM.yyyy") & ";" & CStr(lngMaxGap) & ";" & CStr(lngDays) & ";" & CStr(lngBreaks) & ControlChars.CrLf
+            streamWriter.WriteLine(strTemp)
             streamWriter.Flush()
             While streamReader.Peek <> -1
-                DateiEnd = streamReader.ReadLine
-                streamWriter.WriteLine(DateiEnd)
+                strTemp = streamReader.ReadLine
+                streamWriter.WriteLine(strTemp)
             End While
             streamWriter.Flush()
 
