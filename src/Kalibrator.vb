@@ -327,7 +327,7 @@ Module Kalibrator
         Dim Calibration As New structCalib
         Dim conTGW As OleDbConnection, conWetterlage As OleDbConnection
         Dim dblBorders(,,,) As Double
-        Dim FirstHour() As Double
+        Dim dblTGW() As Double
         Dim VD, dblKE1 As Double
         Dim VL(), VL2(), VL4(), VL8() As Double
         Dim dblWeibull(,) As Double
@@ -336,7 +336,7 @@ Module Kalibrator
         Dim dtSD, Ro As Date
         Dim dtMin, dtMax As Date
         Dim Filestream As FileStream
-        Dim i, lngHour, NDay, Z2, NMonth, NYear, lngCountVerl As Integer
+        Dim i, lngDate, NDay, lngStart, NMonth, NYear, lngHourFormat As Integer
         Dim lngCount() As Integer
         Dim intJZ, IndWD, PositionClass1, VolumeClass, lngJB, lngWL As Short
         Dim memKE1, memKE2, memKE3, memKE4, memKE5, msForMD As MemoryStream
@@ -344,20 +344,20 @@ Module Kalibrator
         Dim zwSampleP As New Weibullator.structSample
         Dim Reader As StreamReader
         Dim input() As String
-        Dim strStationShort, strStationLong, strJZ, strLine, strExc, strSep, strOut1 As String
+        Dim strStationShort, strStationLong, strJZ, strLine, strExc, strDIV, strWF As String
         Dim strExt As String = Nothing
         Dim bFlagDay As Boolean
 
         ' ############ Statische Daten ##############
-        Dim con As Boolean = True
-        Dim ClassMatrix(,) As String = {{"0", "00"}, {"1", "01"}, {"2", "02"}, {"3", "03"}, {"4", "04"}, {"5", "05"}, {"6", "06"}, {"7", "07"}, {"8", "08"}, {"9", "09"}, {"10", "10"}, {"11", "11"}, {"12", "12"}, {"13", "13"}, {"14", "14"}, {"15", "15"}, _
+        Dim bFirst As Boolean = True
+        Dim strHours(,) As String = {{"0", "00"}, {"1", "01"}, {"2", "02"}, {"3", "03"}, {"4", "04"}, {"5", "05"}, {"6", "06"}, {"7", "07"}, {"8", "08"}, {"9", "09"}, {"10", "10"}, {"11", "11"}, {"12", "12"}, {"13", "13"}, {"14", "14"}, {"15", "15"}, _
             {"16", "16"}, {"17", "17"}, {"18", "18"}, {"19", "19"}, {"20", "20"}, {"21", "21"}, {"22", "22"}, {"23", "23"}, _
             {"0", "00"}, {"1", "01"}, {"2", "02"}, {"3", "03"}, {"4", "04"}, {"5", "05"}, {"6", "06"}, {"7", "07"}, {"8", "08"}, {"9", "09"}, {"10", "10"}, {"11", "11"}, {"12", "12"}, {"13", "13"}, {"14", "14"}, {"15", "15"}}
         Dim OutputArray() As Integer = {0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12, 13, 14, 15, 16, 17, 18, 19, 20, 21, 22, 23, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12, 13, 14, 15}
 
         ' ############### Dynamische Datenobjekte ##############
         ReDim lngCount(5)
-        ReDim FirstHour(1)
+        ReDim dblTGW(1)
         ReDim VL(39)
         ReDim VL2(19)
         ReDim VL4(9)
@@ -421,10 +421,10 @@ Module Kalibrator
             dblKE1 = 0
             input = Split(Reader.ReadLine, ";")
 
-            lngHour = CInt(input(0))
-            NYear = CInt(lngHour \ 10000)
-            NMonth = CInt((lngHour - NYear * 10000) \ 100)
-            NDay = CInt(lngHour - (NYear * 10000) - (NMonth * 100))
+            lngDate = CInt(input(0))
+            NYear = lngDate \ 10000
+            NMonth = (lngDate - NYear * 10000) \ 100
+            NDay = lngDate - (NYear * 10000) - (NMonth * 100)
             dtSD = DateSerial(NYear, NMonth, NDay)
             ' April to September is summer (0), all other months are winter (1).
             If NMonth < 10 And NMonth > 3 Then
@@ -436,25 +436,25 @@ Module Kalibrator
             End If
 
             ' The first line with an hour below 10 fixes the hour format for the whole file.
-            ' Zero-padded text selects column 1 of ClassMatrix and makes "00" the day start;
+            ' Zero-padded text selects column 1 of strHours and makes "00" the day start;
             ' otherwise "0" is the day start.
-            If con Then
+            If bFirst Then
                 If Integer.Parse(input(1)) < 10 Then
                     If input(1).ToString.Length > 1 Then
                         strExt = "0"
-                        lngCountVerl = 1
+                        lngHourFormat = 1
                     End If
-                    con = False
+                    bFirst = False
                 End If
             End If
 
 
             If StrComp(input(1), strExt & "0") = 0 Then
                 ' in case a day starts at 00:00
-                Z2 = 0
+                lngStart = 0
             ElseIf StrComp(input(1), "16") = 0 Then
                 ' in case a day begins at 16:00, the overlap of the precedent day is taken over
-                Z2 = 16
+                lngStart = 16
                 For i = 0 To 15
                     ' Restores the overlap: hours 0-15 of this day are indices 24-39 of the
                     ' previous file day, which the import wrote only once.
@@ -472,9 +472,9 @@ Module Kalibrator
                 Exit Sub
             End If
 
-            For i = Z2 To 39
+            For i = lngStart To 39
                 ' do this for every hour of (the given part of) a day
-                If StrComp(input(1), ClassMatrix(i, lngCountVerl)) = 0 Then
+                If StrComp(input(1), strHours(i, lngHourFormat)) = 0 Then
                     ' Wert auf eine Stelle begrenzen, Lücken als 0 werten
                     VD = Math.Round(CDbl(input(2)), 1)
                     If VD = -9.9 Then VD = 0
@@ -641,13 +641,13 @@ ran:            If lngWL <> 999 Then
                 ' Tagesebene
                 IndWD = 0
                 ' Tageswerte des Vor- und Folgetages ermitteln
-                FirstHour = getTGW(conTGW, dtSD, strStationShort, "KDB_TGW" & strJZ)
+                dblTGW = getTGW(conTGW, dtSD, strStationShort, "KDB_TGW" & strJZ)
                 ' A missing daily value (-9.9) is replaced by the 8-hour pre-run or post-run sum,
                 ' so the day still gets neighbours for its position class.
-                If FirstHour(0) = -9.9 Then FirstHour(0) = VL8(0)
-                If FirstHour(1) = -9.9 Then FirstHour(1) = VL8(4)
+                If dblTGW(0) = -9.9 Then dblTGW(0) = VL8(0)
+                If dblTGW(1) = -9.9 Then dblTGW(1) = VL8(4)
 
-                PositionClass1 = getPositionClass(FirstHour(0), FirstHour(1))
+                PositionClass1 = getPositionClass(dblTGW(0), dblTGW(1))
                 VolumeClass = getVolumeClass(dblBorders(PositionClass1, lngWL, IndWD, intJZ), dblKE1)
 
                 ' Verlaufsschema des Tagesvolumens (KE1) auf die drei 8-Stunden-Volumina
@@ -699,7 +699,7 @@ ran:            If lngWL <> 999 Then
 
                 ' Reduzierte Reihen für die KE-Ausgabe zwischenspeichern
                 If bKEOutput Then
-                    FirstHour(0) = dblKE1
+                    dblTGW(0) = dblKE1
                     ' The ranges cover exactly the core period on each level: 24 hourly, 12
                     ' two-hour, 6 four-hour and 3 eight-hour values, plus the day total. The last
                     ' argument of seriesToFile below is the number of hours per value.
@@ -707,7 +707,7 @@ ran:            If lngWL <> 999 Then
                     lngCount(3) += Disaggregator.arrayToStream(wrKE4, VL2, 4, 15)
                     lngCount(2) += Disaggregator.arrayToStream(wrKE3, VL4, 2, 7)
                     lngCount(1) += Disaggregator.arrayToStream(wrKE2, VL8, 1, 3)
-                    lngCount(0) += Disaggregator.arrayToStream(wrKE1, FirstHour, 0, 0)
+                    lngCount(0) += Disaggregator.arrayToStream(wrKE1, dblTGW, 0, 0)
                 End If
             End If
         End While
@@ -724,14 +724,14 @@ ran:            If lngWL <> 999 Then
 
         'Output der Divisionsanteile und Wichtungsfaktoren je Jahreszeit
         For intJZ = 0 To 1
-            strSep = outputDIV(intJZ, Calibration, dblWeibull, bWLSpec)
-            strOut1 = outputWF(intJZ, dblBorders, Calibration, bWLSpec)
+            strDIV = outputDIV(intJZ, Calibration, dblWeibull, bWLSpec)
+            strWF = outputWF(intJZ, dblBorders, Calibration, bWLSpec)
             If intJZ = 0 Then
                 strExt = "_Sommer.txt"
             Else
                 strExt = "_Winter.txt"
             End If
-            writeData(strPath & strExt, strSep & strOut1)
+            writeData(strPath & strExt, strDIV & strWF)
         Next intJZ
 
         If bKEOutput Then
@@ -744,9 +744,9 @@ ran:            If lngWL <> 999 Then
             VL2 = Disaggregator.streamToArray(lngCount(3), memKE4)
             VL4 = Disaggregator.streamToArray(lngCount(2), memKE3)
             VL8 = Disaggregator.streamToArray(lngCount(1), memKE2)
-            FirstHour = Disaggregator.streamToArray(lngCount(0), memKE1)
+            dblTGW = Disaggregator.streamToArray(lngCount(0), memKE1)
             strPath = getDirectory(strConstPathLogs & strStationShort & "_KE_Reihen\") & strStationShort & "_Kalib"
-            Disaggregator.seriesToFile(strPath & "_KE1.txt", lngCount(0), Ro, FirstHour, 24)
+            Disaggregator.seriesToFile(strPath & "_KE1.txt", lngCount(0), Ro, dblTGW, 24)
             Disaggregator.seriesToFile(strPath & "_KE2.txt", lngCount(1), Ro, VL8, 8)
             Disaggregator.seriesToFile(strPath & "_KE3.txt", lngCount(2), Ro, VL4, 4)
             Disaggregator.seriesToFile(strPath & "_KE4.txt", lngCount(3), Ro, VL2, 2)
@@ -1079,17 +1079,17 @@ ran:            If lngWL <> 999 Then
     ''' </summary>
     Private Function calcVolumeClassBorder(ByRef srInput As StreamReader, ByRef strStation As String, Optional ByVal bWLSpec As Boolean = False) As Double(,,,)
         Dim dtMax, dtMin, nDate As Date
-        Dim Counter1, lngNYear, lngNMonth, NDay, lngWL, lngWLMax As Integer
+        Dim lngDate, lngNYear, lngNMonth, NDay, lngWL, lngWLMax As Integer
         Dim lngJB As Short
-        Dim MainC2, MainC3, dblLowCon, dblHighCon As Double
+        Dim VD, dblNext, dblPrev, dblKE1 As Double
         Dim storeRainSD() As Double
-        Dim MainC(39) As Double
+        Dim VL(39) As Double
         Dim storeSD(1) As Double
-        Dim traklaz(3, 7, 3, 1) As Double
-        Dim strBorders(3, 7, 3, 1) As Double
-        Dim CountVerhalten(3, 7, 3, 1) As Long
+        Dim dblBorders(3, 7, 3, 1) As Double
+        Dim dblSums(3, 7, 3, 1) As Double
+        Dim lngCounts(3, 7, 3, 1) As Long
         Dim bCondition As Boolean
-        Dim Exclude1, Exclude3, exitMS, h As Integer
+        Dim intJZ, lngHourFormat, lngStart, h As Integer
         Dim conWet As OleDbConnection
         Dim con As OleDbConnection
         Dim bFirst As Boolean = True
@@ -1097,7 +1097,7 @@ ran:            If lngWL <> 999 Then
         Dim strExclude As String = Nothing
         Dim inp() As String
         ReDim storeRainSD(19)
-        Dim StaticArray(,) As String = {{"0", "00"}, {"1", "01"}, {"2", "02"}, {"3", "03"}, {"4", "04"}, {"5", "05"}, {"6", "06"}, {"7", "07"}, {"8", "08"}, {"9", "09"}, {"10", "10"}, {"11", "11"}, {"12", "12"}, {"13", "13"}, {"14", "14"}, {"15", "15"}, _
+        Dim strHours(,) As String = {{"0", "00"}, {"1", "01"}, {"2", "02"}, {"3", "03"}, {"4", "04"}, {"5", "05"}, {"6", "06"}, {"7", "07"}, {"8", "08"}, {"9", "09"}, {"10", "10"}, {"11", "11"}, {"12", "12"}, {"13", "13"}, {"14", "14"}, {"15", "15"}, _
                 {"16", "16"}, {"17", "17"}, {"18", "18"}, {"19", "19"}, {"20", "20"}, {"21", "21"}, {"22", "22"}, {"23", "23"}, _
                 {"0", "00"}, {"1", "01"}, {"2", "02"}, {"3", "03"}, {"4", "04"}, {"5", "05"}, {"6", "06"}, {"7", "07"}, {"8", "08"}, {"9", "09"}, {"10", "10"}, {"11", "11"}, {"12", "12"}, {"13", "13"}, {"14", "14"}, {"15", "15"}}
 
@@ -1119,29 +1119,29 @@ ran:            If lngWL <> 999 Then
         srInput.ReadLine()
 
         While srInput.Peek <> -1
-            dblHighCon = 0
+            dblKE1 = 0
             inp = Split(srInput.ReadLine, ";")
-            Counter1 = Integer.Parse(inp(0))
-            lngNYear = CInt(Counter1 \ 10000)
-            lngNMonth = CInt((Counter1 - lngNYear * 10000) \ 100)
-            NDay = CInt(Counter1 - (lngNYear * 10000) - (lngNMonth * 100))
+            lngDate = Integer.Parse(inp(0))
+            lngNYear = lngDate \ 10000
+            lngNMonth = (lngDate - lngNYear * 10000) \ 100
+            NDay = lngDate - (lngNYear * 10000) - (lngNMonth * 100)
             nDate = DateSerial(lngNYear, lngNMonth, NDay)
 
             If lngNMonth < 10 And lngNMonth > 3 Then
-                Exclude1 = 0
+                intJZ = 0
                 strExt = "_SoHJ"
             Else
-                Exclude1 = 1
+                intJZ = 1
                 strExt = "_WiHJ"
             End If
 
             ' The first line with an hour below 10 fixes the hour format, as in calcCascade:
-            ' zero-padded hours select column 1 of StaticArray.
+            ' zero-padded hours select column 1 of strHours.
             If bFirst Then
                 If Integer.Parse(inp(1)) < 10 Then
                     If inp(1).ToString.Length > 1 Then
                         strExclude = "0"
-                        Exclude3 = 1
+                        lngHourFormat = 1
                     End If
                     bFirst = False
                 End If
@@ -1149,14 +1149,14 @@ ran:            If lngWL <> 999 Then
 
 
             If StrComp(inp(1), strExclude & "0") = 0 Then
-                exitMS = 0
+                lngStart = 0
             ElseIf StrComp(inp(1), "16") = 0 Then
-                exitMS = 16
+                lngStart = 16
                 For h = 0 To 15
                     ' Same overlap restore as in calcCascade: indices 0-15 come from 24-39 of the
                     ' previous day.
-                    MainC(h) = MainC(h + 24)
-                    If h > 7 Then dblHighCon = dblHighCon + MainC(h)
+                    VL(h) = VL(h + 24)
+                    If h > 7 Then dblKE1 = dblKE1 + VL(h)
                 Next h
             Else
                 MessageBox.Show("Der Beginn des Tages " & nDate.ToString & " der reduzierten Zeitreihe entsprechen nicht der erwarteten Uhrzeit!" & ControlChars.CrLf & _
@@ -1165,11 +1165,11 @@ ran:            If lngWL <> 999 Then
                 GoTo ran
             End If
 
-            For h = exitMS To 39
-                If StrComp(inp(1), StaticArray(h, Exclude3)) = 0 Then
-                    MainC2 = Math.Round(CDbl(inp(2)), 1)
-                    MainC(h) = MainC2
-                    If h > 7 And h < 32 Then dblHighCon = dblHighCon + MainC2
+            For h = lngStart To 39
+                If StrComp(inp(1), strHours(h, lngHourFormat)) = 0 Then
+                    VD = Math.Round(CDbl(inp(2)), 1)
+                    VL(h) = VD
+                    If h > 7 And h < 32 Then dblKE1 = dblKE1 + VD
                     If h < 39 Then inp = Split(srInput.ReadLine, ";")
                 Else
                     MessageBox.Show("Die Stunden entsprechen nicht der erwarteten Abfolge!" & ControlChars.CrLf & _
@@ -1178,7 +1178,7 @@ ran:            If lngWL <> 999 Then
                 End If
             Next h
 
-            If dblHighCon > 0 Then
+            If dblKE1 > 0 Then
                 If bWLSpec Then
                     If nDate <= dtMax And nDate >= dtMin Then
                         lngWL = getWL(conWet, nDate, strConstTabWLRe)
@@ -1193,8 +1193,8 @@ ran:            If lngWL <> 999 Then
                     'Zusammengehörende Stundenwerte zu 2-Stunden-Werten zusammensetzen
                     For h = 0 To 19
                         storeRainSD(h) = 0
-                        If MainC(h * 2) > 0 Then storeRainSD(h) = storeRainSD(h) + MainC(h * 2)
-                        If MainC(h * 2 + 1) > 0 Then storeRainSD(h) = storeRainSD(h) + MainC(h * 2 + 1)
+                        If VL(h * 2) > 0 Then storeRainSD(h) = storeRainSD(h) + VL(h * 2)
+                        If VL(h * 2 + 1) > 0 Then storeRainSD(h) = storeRainSD(h) + VL(h * 2 + 1)
                     Next h
 
 
@@ -1207,22 +1207,22 @@ ran:            If lngWL <> 999 Then
                         If storeRainSD(h * 4 + 4) > 0 Or storeRainSD(h * 4 + 5) > 0 Then
                             If storeRainSD(h * 4 + 4) > 0 Then
                                 lngJB = getPositionClass(storeRainSD(h * 4 + 3), storeRainSD(h * 4 + 5))
-                                strBorders(lngJB, lngWL, 3, Exclude1) += storeRainSD(h * 4 + 4)
-                                CountVerhalten(lngJB, lngWL, 3, Exclude1) += 1
+                                dblSums(lngJB, lngWL, 3, intJZ) += storeRainSD(h * 4 + 4)
+                                lngCounts(lngJB, lngWL, 3, intJZ) += 1
                             End If
                             If storeRainSD(h * 4 + 5) > 0 Then
                                 lngJB = getPositionClass(storeRainSD(h * 4 + 4), storeRainSD(h * 4 + 6))
-                                strBorders(lngJB, lngWL, 3, Exclude1) += storeRainSD(h * 4 + 5)
-                                CountVerhalten(lngJB, lngWL, 3, Exclude1) += 1
+                                dblSums(lngJB, lngWL, 3, intJZ) += storeRainSD(h * 4 + 5)
+                                lngCounts(lngJB, lngWL, 3, intJZ) += 1
                             End If
 
                             ' The 4-hour half counts once if either of its 2-hour parts is wet.
                             ' Its neighbours are the adjacent 4-hour sums.
-                            dblLowCon = storeRainSD(h * 4 + 2) + storeRainSD(h * 4 + 3)
-                            MainC3 = storeRainSD(h * 4 + 6) + storeRainSD(h * 4 + 7)
-                            lngJB = getPositionClass(dblLowCon, MainC3)
-                            strBorders(lngJB, lngWL, 2, Exclude1) += storeRainSD(h * 4 + 4) + storeRainSD(h * 4 + 5)
-                            CountVerhalten(lngJB, lngWL, 2, Exclude1) += 1
+                            dblPrev = storeRainSD(h * 4 + 2) + storeRainSD(h * 4 + 3)
+                            dblNext = storeRainSD(h * 4 + 6) + storeRainSD(h * 4 + 7)
+                            lngJB = getPositionClass(dblPrev, dblNext)
+                            dblSums(lngJB, lngWL, 2, intJZ) += storeRainSD(h * 4 + 4) + storeRainSD(h * 4 + 5)
+                            lngCounts(lngJB, lngWL, 2, intJZ) += 1
                             bCondition = True
                         End If
 
@@ -1230,32 +1230,32 @@ ran:            If lngWL <> 999 Then
                         If storeRainSD(h * 4 + 6) > 0 Or storeRainSD(h * 4 + 7) > 0 Then
                             If storeRainSD(h * 4 + 6) > 0 Then
                                 lngJB = getPositionClass(storeRainSD(h * 4 + 5), storeRainSD(h * 4 + 7))
-                                strBorders(lngJB, lngWL, 3, Exclude1) += storeRainSD(h * 4 + 6)
-                                CountVerhalten(lngJB, lngWL, 3, Exclude1) += 1
+                                dblSums(lngJB, lngWL, 3, intJZ) += storeRainSD(h * 4 + 6)
+                                lngCounts(lngJB, lngWL, 3, intJZ) += 1
                             End If
 
                             If storeRainSD(h * 4 + 7) > 0 Then
                                 lngJB = getPositionClass(storeRainSD(h * 4 + 6), storeRainSD(h * 4 + 8))
-                                strBorders(lngJB, lngWL, 3, Exclude1) += storeRainSD(h * 4 + 7)
-                                CountVerhalten(lngJB, lngWL, 3, Exclude1) += 1
+                                dblSums(lngJB, lngWL, 3, intJZ) += storeRainSD(h * 4 + 7)
+                                lngCounts(lngJB, lngWL, 3, intJZ) += 1
                             End If
 
-                            dblLowCon = storeRainSD(h * 4 + 4) + storeRainSD(h * 4 + 5)
-                            MainC3 = storeRainSD(h * 4 + 8) + storeRainSD(h * 4 + 9)
-                            lngJB = getPositionClass(dblLowCon, MainC3)
-                            strBorders(lngJB, lngWL, 2, Exclude1) += storeRainSD(h * 4 + 6) + storeRainSD(h * 4 + 7)
-                            CountVerhalten(lngJB, lngWL, 2, Exclude1) += 1
+                            dblPrev = storeRainSD(h * 4 + 4) + storeRainSD(h * 4 + 5)
+                            dblNext = storeRainSD(h * 4 + 8) + storeRainSD(h * 4 + 9)
+                            lngJB = getPositionClass(dblPrev, dblNext)
+                            dblSums(lngJB, lngWL, 2, intJZ) += storeRainSD(h * 4 + 6) + storeRainSD(h * 4 + 7)
+                            lngCounts(lngJB, lngWL, 2, intJZ) += 1
                             bCondition = True
                         End If
 
                         ' The 8-hour block counts only when at least one of its halves is wet. Its
                         ' neighbours are the 8-hour sums before and after it.
                         If bCondition Then
-                            dblLowCon = storeRainSD(h * 4 + 0) + storeRainSD(h * 4 + 1) + storeRainSD(h * 4 + 2) + storeRainSD(h * 4 + 3)
-                            MainC3 = storeRainSD(h * 4 + 8) + storeRainSD(h * 4 + 9) + storeRainSD(h * 4 + 10) + storeRainSD(h * 4 + 11)
-                            lngJB = getPositionClass(dblLowCon, MainC3)
-                            strBorders(lngJB, lngWL, 1, Exclude1) += storeRainSD(h * 4 + 4) + storeRainSD(h * 4 + 5) + storeRainSD(h * 4 + 6) + storeRainSD(h * 4 + 7)
-                            CountVerhalten(lngJB, lngWL, 1, Exclude1) += 1
+                            dblPrev = storeRainSD(h * 4 + 0) + storeRainSD(h * 4 + 1) + storeRainSD(h * 4 + 2) + storeRainSD(h * 4 + 3)
+                            dblNext = storeRainSD(h * 4 + 8) + storeRainSD(h * 4 + 9) + storeRainSD(h * 4 + 10) + storeRainSD(h * 4 + 11)
+                            lngJB = getPositionClass(dblPrev, dblNext)
+                            dblSums(lngJB, lngWL, 1, intJZ) += storeRainSD(h * 4 + 4) + storeRainSD(h * 4 + 5) + storeRainSD(h * 4 + 6) + storeRainSD(h * 4 + 7)
+                            lngCounts(lngJB, lngWL, 1, intJZ) += 1
                         End If
                     Next h
                     ' Laden der Tageswerte des Vor- und Folgetages
@@ -1275,8 +1275,8 @@ ran:            If lngWL <> 999 Then
                     End If
 
                     lngJB = getPositionClass(storeSD(0), storeSD(1))
-                    CountVerhalten(lngJB, lngWL, 0, Exclude1) += 1
-                    strBorders(lngJB, lngWL, 0, Exclude1) += Math.Round(dblHighCon, 1)
+                    lngCounts(lngJB, lngWL, 0, intJZ) += 1
+                    dblSums(lngJB, lngWL, 0, intJZ) += Math.Round(dblKE1, 1)
 
                 End If
 
@@ -1292,21 +1292,21 @@ ran:            If lngWL <> 999 Then
         For lngJB = 0 To 3
             For lngWL = 0 To lngWLMax
                 For h = 0 To 3
-                    If CountVerhalten(lngJB, lngWL, h, 0) > 0 Then
-                        traklaz(lngJB, lngWL, h, 0) = Math.Round(strBorders(lngJB, lngWL, h, 0) / CountVerhalten(lngJB, lngWL, h, 0), 1)
+                    If lngCounts(lngJB, lngWL, h, 0) > 0 Then
+                        dblBorders(lngJB, lngWL, h, 0) = Math.Round(dblSums(lngJB, lngWL, h, 0) / lngCounts(lngJB, lngWL, h, 0), 1)
                     Else
-                        traklaz(lngJB, lngWL, h, 0) = 99
+                        dblBorders(lngJB, lngWL, h, 0) = 99
                     End If
-                    If CountVerhalten(lngJB, lngWL, h, 1) > 0 Then
-                        traklaz(lngJB, lngWL, h, 1) = Math.Round(strBorders(lngJB, lngWL, h, 1) / CountVerhalten(lngJB, lngWL, h, 1), 1)
+                    If lngCounts(lngJB, lngWL, h, 1) > 0 Then
+                        dblBorders(lngJB, lngWL, h, 1) = Math.Round(dblSums(lngJB, lngWL, h, 1) / lngCounts(lngJB, lngWL, h, 1), 1)
                     Else
-                        traklaz(lngJB, lngWL, h, 1) = 99
+                        dblBorders(lngJB, lngWL, h, 1) = 99
                     End If
                 Next h
             Next lngWL
         Next lngJB
 
-        calcVolumeClassBorder = traklaz
+        calcVolumeClassBorder = dblBorders
         Exit Function
 ran:
         If bWLSpec Then conWet.Close()
