@@ -119,13 +119,13 @@ Module Disaggregator
     End Sub
 
     ''' <summary>
-    ''' bRetVal doubles as the scenario flag. It selects the WL_ parameter files, makes the readers
+    ''' bScenario selects the WL_ parameter files, makes the readers
     ''' expect eight weather-pattern blocks and makes Kaskade look up patterns. Returns False when
     ''' readStation or Kaskade reports failure. On success dblOutputSeries has upper index
     ''' Parameter.intZellen, and KEMax 4 gives 24 values per day.
     ''' </summary>
     Public Function startDisagg(ByRef Parameter As structParam, ByRef dblOutputSeries() As Double, ByRef strPath As String, ByVal bVerteilung As Boolean, ByVal bKEOutput As Boolean, Optional ByVal KEMax As Short = 4, Optional ByVal intColumn As Integer = 1) As Boolean
-        Dim bRetVal As Boolean
+        Dim bScenario As Boolean
         Dim fsParam As FileStream, fsInput As FileStream
         Dim srParam As StreamReader
         Dim msOutput As MemoryStream
@@ -135,9 +135,9 @@ Module Disaggregator
         ' file name.
         If String.IsNullOrEmpty(Parameter.strSzenario) Then
             Parameter.strSzenario = "keinWL"
-            bRetVal = False
+            bScenario = False
         Else
-            bRetVal = True
+            bScenario = True
         End If
 
         'search for the correct hydrostation, returns the name and id of the hydrostation and sets the number of cells needed (= length(Series)-1)
@@ -146,19 +146,19 @@ Module Disaggregator
         'loading the correct parameterfiles
         For I = 0 To 1  'SHY and WHY
             'Open file and create StreamReader
-            fsParam = streamParam(bRetVal, Parameter.strHSName, CShort(I))
+            fsParam = streamParam(bScenario, Parameter.strHSName, CShort(I))
             If fsParam Is Nothing Then Return False
             srParam = New StreamReader(fsParam)
 
             'reading the parameters
-            If Not (readDivParam(srParam, Parameter, CShort(I), bRetVal) And readRRAvg(srParam, Parameter, CShort(I), bRetVal) And readWFParam(srParam, Parameter, CShort(I), bRetVal) And readWFClasses(srParam, Parameter, CShort(I), bRetVal)) Then Return False
+            If Not (readDivParam(srParam, Parameter, CShort(I), bScenario) And readRRAvg(srParam, Parameter, CShort(I), bScenario) And readWFParam(srParam, Parameter, CShort(I), bScenario) And readWFClasses(srParam, Parameter, CShort(I), bScenario)) Then Return False
 
             srParam.Close()
             fsParam.Close()
         Next I
 
         'print parameter matrix
-        printParameterMatrix(Parameter, bRetVal)
+        printParameterMatrix(Parameter, bScenario)
 
         'convert input stream to memory stream
         fsInput = New FileStream(strPath, FileMode.Open)
@@ -168,7 +168,7 @@ Module Disaggregator
         fsInput.Dispose()
 
         'calling Kaskade
-        If Not Kaskade(msOutput, Parameter, bRetVal, KEMax, bVerteilung, bKEOutput) Then Return False
+        If Not Kaskade(msOutput, Parameter, bScenario, KEMax, bVerteilung, bKEOutput) Then Return False
 
         'convert output stream to array
         dblOutputSeries = streamToArray(Parameter.intZellen, msOutput)
@@ -257,29 +257,29 @@ Module Disaggregator
     Public Function Kaskade(ByRef inputStream As MemoryStream, ByRef Parameter As structParam, ByRef bScenario As Boolean, ByVal KEMax As Short, ByVal bVerteilung As Boolean, ByVal bKEOutput As Boolean) As Boolean
         'at first make shure that the water level structure to map WL to datetime is available, or no scenario is used
         Dim connDB As OleDb.OleDbConnection
-        Dim strSzenarioPath As String
+        Dim strTable As String
         Dim dtWLEnd As Date, dtWLStart As Date
         Dim strBedingung As String
 
         If bScenario Then
             If (String.Compare(Parameter.strSzenario, "Historisch") = 0) Then
-                strSzenarioPath = "objWL_ERA40_Re_feuchte"
+                strTable = "objWL_ERA40_Re_feuchte"
             Else
-                strSzenarioPath = "objWL_WEREXIV_L" & Parameter.strLauf & "_" & Parameter.strSzenario & "_feuchte"
+                strTable = "objWL_WEREXIV_L" & Parameter.strLauf & "_" & Parameter.strSzenario & "_feuchte"
             End If
 
             connDB = connectDB("WL_WEREXIV.mdb")
             strBedingung = "max"
-            dtWLEnd = getWLMaxDate(connDB, strBedingung, strSzenarioPath)
+            dtWLEnd = getWLMaxDate(connDB, strBedingung, strTable)
             strBedingung = "min"
-            dtWLStart = getWLMaxDate(connDB, strBedingung, strSzenarioPath)
+            dtWLStart = getWLMaxDate(connDB, strBedingung, strTable)
             ' A bound equal to the default Date value aborts the run.
             If dtWLEnd = #12:00:00 AM# Or dtWLStart = #12:00:00 AM# Then connDB.Close() : Return False
         End If
 
         Dim KE As Integer
         Dim bBedingung As Boolean
-        Dim strDBName As String
+        Dim strText As String
 
         ' One generator serves all levels. A new Random() is seeded from the clock, so repeated
         ' runs differ.
@@ -318,15 +318,15 @@ Module Disaggregator
 
             If bScenario Then
                 If dtDate <= dtWLEnd And dtDate >= dtWLStart Then
-                    shtWL = getWL(connDB, dtDate, strSzenarioPath)
+                    shtWL = getWL(connDB, dtDate, strTable)
                 Else
                     If dtDate < dtWLStart Then
-                        strDBName = "vor dem Beginn der Wetterlagenzeitreihe am " & dtWLStart.ToShortDateString
+                        strText = "vor dem Beginn der Wetterlagenzeitreihe am " & dtWLStart.ToShortDateString
                     Else
-                        strDBName = "hinter dem Ende der Wetterlagenzeitreihe am " & dtWLEnd.ToShortDateString
+                        strText = "hinter dem Ende der Wetterlagenzeitreihe am " & dtWLEnd.ToShortDateString
                     End If
 
-                    MessageBox.Show("Das Datum " & dtDate.ToShortDateString & " liegt " & strDBName & "!" & vbNewLine & "Passen sie die Zeitreihe der Tageswerte entsprechend an.", "Eingabefehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    MessageBox.Show("Das Datum " & dtDate.ToShortDateString & " liegt " & strText & "!" & vbNewLine & "Passen sie die Zeitreihe der Tageswerte entsprechend an.", "Eingabefehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     connDB.Close()
                     connDB = Nothing
                     Return False
@@ -364,15 +364,15 @@ Module Disaggregator
 
                     If bScenario Then
                         If dtDate <= dtWLEnd And dtDate >= dtWLStart Then
-                            shtWL = getWL(connDB, dtDate, strSzenarioPath)
+                            shtWL = getWL(connDB, dtDate, strTable)
                         Else
                             If dtDate < dtWLStart Then
-                                strDBName = "vor dem Beginn der Wetterlagenzeitreihe am " & dtWLStart.ToShortDateString
+                                strText = "vor dem Beginn der Wetterlagenzeitreihe am " & dtWLStart.ToShortDateString
                             Else
-                                strDBName = "hinter dem Ende der Wetterlagenzeitreihe am " & dtWLEnd.ToShortDateString
+                                strText = "hinter dem Ende der Wetterlagenzeitreihe am " & dtWLEnd.ToShortDateString
                             End If
 
-                            MessageBox.Show("Das Datum " & dtDate.ToShortDateString & " liegt " & strDBName & "!" & vbNewLine & "Passen sie die Zeitreihe der Tageswerte entsprechend an.", "Eingabefehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            MessageBox.Show("Das Datum " & dtDate.ToShortDateString & " liegt " & strText & "!" & vbNewLine & "Passen sie die Zeitreihe der Tageswerte entsprechend an.", "Eingabefehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
                             connDB.Close()
                             connDB = Nothing
                             Return False
@@ -414,9 +414,9 @@ Module Disaggregator
                 End Select
 
                 dblSeries = streamToArray(Parameter.intZellen, msRR)
-                strDBName = getDirectory("\Logs\" & Parameter.strName & "_KE_Reihen\") & Parameter.strName & "_" & Parameter.strSzenario
+                strText = getDirectory("\Logs\" & Parameter.strName & "_KE_Reihen\") & Parameter.strName & "_" & Parameter.strSzenario
 
-                seriesToFile(strDBName & "_KE" & CStr(KE + 2) & ".txt", Parameter.intZellen, Parameter.dtStart.AddHours(7), dblSeries, intZeile)
+                seriesToFile(strText & "_KE" & CStr(KE + 2) & ".txt", Parameter.intZellen, Parameter.dtStart.AddHours(7), dblSeries, intZeile)
             End If
 
             'set pointer to the beginning of inputstream and overwrites the previous rows with the resultstream
@@ -447,7 +447,7 @@ Module Disaggregator
     ''' comparing the value with the border for its PK, pattern, level and half year.
     ''' Parameter.intZellen grows by 3 at level 0 and by 2 at later levels.
     ''' </summary>
-    Private Function StepDisagg(ByRef swRR As StreamWriter, ByRef Parameter As structParam, ByRef rndGen As Random, ByRef dblRRPrev As Double, ByRef dblRR As Double, ByRef dblRRNext As Double, ByRef KE As Short, ByRef WL As Short, ByRef JZ As Short, ByRef intZellen As Integer, ByVal bVerteilung As Boolean) As Boolean
+    Private Function StepDisagg(ByRef swRR As StreamWriter, ByRef Parameter As structParam, ByRef rndGen As Random, ByRef dblRRPrev As Double, ByRef dblRR As Double, ByRef dblRRNext As Double, ByRef KE As Short, ByRef WL As Short, ByRef JZ As Short, ByRef intRow As Integer, ByVal bVerteilung As Boolean) As Boolean
         ' This function does one (1) the steps of the cascade
         Dim PK As Short, VK As Short
         Dim dblRR8() As Double
@@ -468,10 +468,9 @@ Module Disaggregator
         Else
             dblRR8 = stepDisaggBF2(Parameter, rndGen, dblRR, VK, WL, PK, KE, JZ, bVerteilung)
             ' A day at level KE has 3 * 2^(KE-1) values: 3 at level 1, 6 at level 2 and 12 at
-            ' level 3. intZellen here is the 1-based position of dblRR within its day (intRow from
-            ' Kaskade), so True marks the last value of a day and lets Kaskade move to the next
-            ' date.
-            StepDisagg = (intZellen = 2 ^ KE + 2 ^ (KE - 1)) 'the last cascadestep will have 3 input values
+            ' level 3. intRow is the 1-based position of dblRR within its day, so True marks the
+            ' last value of a day and lets Kaskade move to the next date.
+            StepDisagg = (intRow = 2 ^ KE + 2 ^ (KE - 1)) 'the last cascadestep will have 3 input values
         End If
 
         ' writes dblRR8 to stream and add it to intZellen
@@ -1026,7 +1025,7 @@ Module Disaggregator
     ''' </summary>
     Public Function readRRAvg(ByRef srInput As StreamReader, ByRef Parameter As structParam, ByVal JZ As Short, Optional ByVal bWL As Boolean = False) As Boolean
         Dim intMaxWL As Integer = 0
-        Dim HyWa, WL, VK As Integer
+        Dim PK, WL, KE As Integer
         Dim dblLine As String, arrRow() As String
 
         srInput.ReadLine()
@@ -1034,15 +1033,15 @@ Module Disaggregator
 
         If bWL Then intMaxWL = 7
 
-        For HyWa = 0 To 3 'the table has 4 main rows
+        For PK = 0 To 3 'the table has 4 main rows
             dblLine = srInput.ReadLine() 'reading the row id (November1, February1, ...)
             For WL = 0 To intMaxWL 'repeat for wls
                 arrRow = Split(srInput.ReadLine, ";") 'reading the row and splitting it into an array
-                For VK = 0 To 3 'Reading the RRAvg for every class
-                    Parameter.dblBorders(HyWa, WL, VK, JZ) = Double.Parse(arrRow(VK))
-                Next VK
+                For KE = 0 To 3 'Reading the RRAvg for every class
+                    Parameter.dblBorders(PK, WL, KE, JZ) = Double.Parse(arrRow(KE))
+                Next KE
             Next WL
-        Next HyWa
+        Next PK
 
         readRRAvg = True
     End Function
@@ -1056,7 +1055,7 @@ Module Disaggregator
         Dim trdAktuell As Double, trdMin As Double = 1000
         Dim HSRW() As Double, HSHW() As Double, HSNr() As Integer, strHSName() As String
         Dim intCounter As Integer, intMinRow As Integer
-        Dim bWriteToArray As Boolean = True, fs As FileStream, sr As StreamReader, line() As String
+        Dim bFirst As Boolean = True, fs As FileStream, sr As StreamReader, line() As String
         Dim strPath, strDat As String
 
         'loading different RW and HW into table
@@ -1081,9 +1080,9 @@ Module Disaggregator
             trdAktuell = Math.Sqrt((HSRW(intCounter) - Parameter.dblRW) ^ 2 + (HSHW(intCounter) - Parameter.dblHW) ^ 2)
 
             'initializing Minimum
-            If bWriteToArray Then
+            If bFirst Then
                 trdMin = trdAktuell
-                bWriteToArray = False
+                bFirst = False
             End If
 
             'Write the settings for the new minimum
@@ -1108,7 +1107,7 @@ Module Disaggregator
     ''' lines without bWL and 1063 with it.
     ''' </summary>
     Public Function readWFParam(ByRef srInput As StreamReader, ByRef Parameter As structParam, ByVal JZ As Short, Optional ByVal bWL As Boolean = False) As Boolean
-        Dim HyWa As Integer, PK As Integer, Ende As Integer, KE As Integer, j As Integer
+        Dim VK As Integer, PK As Integer, Ende As Integer, WFK As Integer, j As Integer
         Dim intMaxWL As Integer = 0
         Dim dblLine As String
         Dim arrRow() As String
@@ -1124,7 +1123,7 @@ Module Disaggregator
             srInput.ReadLine()
         End If
 
-        For HyWa = 0 To 1 'reading two halfyears
+        For VK = 0 To 1 'reading two volume classes
             dblLine = srInput.ReadLine 'Skipping Monate-line
             For j = 0 To intMaxWL
                 If bWL Then
@@ -1134,16 +1133,15 @@ Module Disaggregator
                     dblLine = srInput.ReadLine() 'Skip PK-line
                     For Ende = 0 To 13 ' Reading the Daten in Wahrscheinlichkeitsunterbereichs-Spalten
                         arrRow = Split(srInput.ReadLine, ";") 'Reading the next row in the file
-                        For KE = 0 To 6
-                            ' KE is the class column here, not a cascade level.
-                            Parameter.dblWF(KE, HyWa, j, PK, Ende, JZ) = Double.Parse(arrRow(KE))
-                        Next KE
+                        For WFK = 0 To 6
+                            Parameter.dblWF(WFK, VK, j, PK, Ende, JZ) = Double.Parse(arrRow(WFK))
+                        Next WFK
                     Next Ende
                     dblLine = srInput.ReadLine() 'reading blankrow
                 Next PK
                 dblLine = srInput.ReadLine() 'reading blank row
             Next j
-        Next HyWa
+        Next VK
 
         readWFParam = True
     End Function
@@ -1153,7 +1151,7 @@ Module Disaggregator
     ''' skipped line. That is 8 lines without bWL and 53 with it.
     ''' </summary>
     Public Function readWFClasses(ByRef srInput As StreamReader, ByRef Parameter As structParam, ByVal JZ As Short, Optional ByVal bWL As Boolean = False) As Boolean
-        Dim HyWa As Integer, PK As Integer, j As Integer
+        Dim VK As Integer, PK As Integer, j As Integer
         Dim intMaxWL As Integer = 0
         Dim arrRow() As String
 
@@ -1168,17 +1166,17 @@ Module Disaggregator
             srInput.ReadLine() 'reading headings for windcover
         End If
 
-        For HyWa = 0 To 1 'reading two halfyears
+        For VK = 0 To 1 'reading two volume classes
             srInput.ReadLine() 'skipping Monate-line
             For j = 0 To intMaxWL
                 arrRow = Split(srInput.ReadLine(), ";") 'reading the wind number into an array
                 For PK = 0 To 3 ' Reading all four PKs
-                    Parameter.intWF1KN(HyWa, j, PK, JZ) = Integer.Parse(arrRow(PK)) ' Reading and checking the last line in WFx-scalings
+                    Parameter.intWF1KN(VK, j, PK, JZ) = Integer.Parse(arrRow(PK)) ' Reading and checking the last line in WFx-scalings
                 Next PK
                 srInput.ReadLine() 'skip PKRow
                 If bWL Then srInput.ReadLine() 'skipping blank line
             Next j
-        Next HyWa
+        Next VK
 
         readWFClasses = True
     End Function
@@ -1204,7 +1202,7 @@ Module Disaggregator
     ''' PK. All eight patterns appear only when bScenario is set.
     ''' </summary>
     Public Sub printParameterMatrix(ByRef Parameter As structParam, ByRef bScenario As Boolean)
-        Dim strText As String, strDBName As String
+        Dim strText As String, strPath As String
         Dim i, j, k, l, m, n, shtMAX, o, p As Integer
         Dim sbString As New System.Text.StringBuilder
 
@@ -1277,8 +1275,8 @@ Module Disaggregator
 
         strText = sbString.ToString()
 
-        strDBName = getDirectory("\Logs\") & "Parameterlog.txt"
-        writeData(strDBName, strText, True)
+        strPath = getDirectory("\Logs\") & "Parameterlog.txt"
+        writeData(strPath, strText, True)
 
     End Sub
 
