@@ -104,7 +104,7 @@ Module Disaggregator
             strEnd = Parameter.dtEnd.Year & IIf(Parameter.dtEnd.Month < 10, "0" & Parameter.dtEnd.Month, Parameter.dtEnd.Month).ToString & IIf(Parameter.dtEnd.Day < 10, "0" & Parameter.dtEnd.Day, Parameter.dtEnd.Day).ToString
             ' The file name has the form <name>_<start yyyymmdd>_<end yyyymmdd>_<scenario>.txt.
             ' Without a scenario the last part is keinWL.
-            strPath = Kalibrator.getDirectory("\Output\") & Parameter.strName & "_" & strStart & "_" & strEnd & "_" & Parameter.strSzenario & ".txt"
+            strPath = Kalibrator.getDirectory(strConstPathOutput) & Parameter.strName & "_" & strStart & "_" & strEnd & "_" & Parameter.strSzenario & ".txt"
 
             'Write the disaggregated series to ASCII file
             seriesToFile(strPath, Parameter.intZellen, dtStart, dblOutput)
@@ -259,20 +259,17 @@ Module Disaggregator
         Dim connDB As OleDb.OleDbConnection
         Dim strTable As String
         Dim dtWLEnd As Date, dtWLStart As Date
-        Dim strBedingung As String
 
         If bScenario Then
             If (String.Compare(Parameter.strSzenario, "Historisch") = 0) Then
-                strTable = "objWL_ERA40_Re_feuchte"
+                strTable = strConstTabWLRe
             Else
-                strTable = "objWL_WEREXIV_L" & Parameter.strLauf & "_" & Parameter.strSzenario & "_feuchte"
+                strTable = strConstTabWL & "L" & Parameter.strLauf & "_" & Parameter.strSzenario & "_feuchte"
             End If
 
-            connDB = connectDB("WL_WEREXIV.mdb")
-            strBedingung = "max"
-            dtWLEnd = getWLMaxDate(connDB, strBedingung, strTable)
-            strBedingung = "min"
-            dtWLStart = getWLMaxDate(connDB, strBedingung, strTable)
+            connDB = connectDB(strConstDBWL)
+            dtWLEnd = getWLMaxDate(connDB, "max", strTable)
+            dtWLStart = getWLMaxDate(connDB, "min", strTable)
             ' A bound equal to the default Date value aborts the run.
             If dtWLEnd = #12:00:00 AM# Or dtWLStart = #12:00:00 AM# Then connDB.Close() : Return False
         End If
@@ -414,7 +411,7 @@ Module Disaggregator
                 End Select
 
                 dblSeries = streamToArray(Parameter.intZellen, msRR)
-                strText = getDirectory("\Logs\" & Parameter.strName & "_KE_Reihen\") & Parameter.strName & "_" & Parameter.strSzenario
+                strText = getDirectory(strConstPathLogs & Parameter.strName & "_KE_Reihen\") & Parameter.strName & "_" & Parameter.strSzenario
 
                 seriesToFile(strText & "_KE" & CStr(KE + 2) & ".txt", Parameter.intZellen, Parameter.dtStart.AddHours(7), dblSeries, intZeile)
             End If
@@ -1056,12 +1053,11 @@ Module Disaggregator
         Dim HSRW() As Double, HSHW() As Double, HSNr() As Integer, strHSName() As String
         Dim intCounter As Integer, intMinRow As Integer
         Dim bFirst As Boolean = True, fs As FileStream, sr As StreamReader, line() As String
-        Dim strPath, strDat As String
+        Dim strPath As String
 
         'loading different RW and HW into table
-        strPath = getDirectory("\Data\") & "Stationsliste.txt"
-        strDat = ""
-        fs = streamInput(strPath, strDat)
+        strPath = getDirectory(strConstPathData) & "Stationsliste.txt"
+        fs = streamInput(strPath)
 
         If fs Is Nothing Then Return False
         sr = New StreamReader(fs)
@@ -1186,7 +1182,7 @@ Module Disaggregator
     ''' _Winter.txt when JZ is 1.
     ''' </summary>
     Public Function streamParam(ByVal bWLSpec As Boolean, ByVal strStatName As String, ByVal JZ As Short) As FileStream
-        Dim strPath As String = getDirectory("\Stationen_Parameter\")
+        Dim strPath As String = getDirectory(strConstPathParam)
 
         If bWLSpec Then strPath = strPath & "WL_"
         strPath = strPath & strStatName & "_Parameter"
@@ -1275,7 +1271,7 @@ Module Disaggregator
 
         strText = sbString.ToString()
 
-        strPath = getDirectory("\Logs\") & "Parameterlog.txt"
+        strPath = getDirectory(strConstPathLogs) & "Parameterlog.txt"
         writeData(strPath, strText, True)
 
     End Sub

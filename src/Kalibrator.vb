@@ -346,14 +346,12 @@ Module Kalibrator
         Dim input() As String
         Dim strStationShort, strStationLong, strJZ, strLine, strExc, strDIV, strWF As String
         Dim strExt As String = Nothing
-        Dim bFlagDay As Boolean
 
         ' ############ Statische Daten ##############
         Dim bFirst As Boolean = True
         Dim strHours(,) As String = {{"0", "00"}, {"1", "01"}, {"2", "02"}, {"3", "03"}, {"4", "04"}, {"5", "05"}, {"6", "06"}, {"7", "07"}, {"8", "08"}, {"9", "09"}, {"10", "10"}, {"11", "11"}, {"12", "12"}, {"13", "13"}, {"14", "14"}, {"15", "15"}, _
             {"16", "16"}, {"17", "17"}, {"18", "18"}, {"19", "19"}, {"20", "20"}, {"21", "21"}, {"22", "22"}, {"23", "23"}, _
             {"0", "00"}, {"1", "01"}, {"2", "02"}, {"3", "03"}, {"4", "04"}, {"5", "05"}, {"6", "06"}, {"7", "07"}, {"8", "08"}, {"9", "09"}, {"10", "10"}, {"11", "11"}, {"12", "12"}, {"13", "13"}, {"14", "14"}, {"15", "15"}}
-        Dim OutputArray() As Integer = {0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12, 13, 14, 15, 16, 17, 18, 19, 20, 21, 22, 23, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12, 13, 14, 15}
 
         ' ############### Dynamische Datenobjekte ##############
         ReDim lngCount(5)
@@ -417,7 +415,6 @@ Module Kalibrator
         While Reader.Peek() <> -1
             ' do this for every day
 
-            bFlagDay = False
             dblKE1 = 0
             input = Split(Reader.ReadLine, ";")
 
@@ -1338,13 +1335,11 @@ ran:
     Friend Function getWL(ByRef con As OleDbConnection, ByVal dtDate As Date, Optional ByVal strTable As String = "objWL_ERA40_Re_feuchte") As Short
         Dim DataCom As OleDbCommand
         Try 'Abrufen des Datums
-            Dim WL As Short
             Dim SqlString As String = "SELECT ZC FROM " & strTable & " WHERE Datum=?;"
             DataCom = New OleDbCommand(SqlString, con)
             DataCom.Parameters.Add("?", OleDbType.Date).Value = dtDate
             ' ZC is shifted down by one so it can index the weather-pattern dimension directly.
-            WL = Convert.ToInt16(DataCom.ExecuteScalar) - 1
-            Return WL
+            Return Convert.ToInt16(DataCom.ExecuteScalar) - 1
         Catch excp As Exception
             MessageBox.Show("Fehler bei WL-Ermittlung!", "Fehler")
             ' 999 marks a failed lookup, and callers skip such days.
