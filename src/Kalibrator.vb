@@ -139,6 +139,7 @@ Module Kalibrator
                     Do Until lngHour = 0 Or streamReader.Peek = -1
                         Input = Split(streamReader.ReadLine, ";")
                         lngHour = CInt(Input(lngLength2 - 2))
+                        lngPeek = streamReader.Peek
                     Loop
                 End If
                 lngDate = CInt(Input(lngLength2 - 3))

@@ -38,4 +38,20 @@ Public Class DatenpraeparierungTests
         Assert.DoesNotContain("20000603;16;0", strLines)
     End Sub
 
+    <Fact>
+    Public Sub importSeries_keeps_the_days_before_a_gap_in_the_last_day()
+        ' Four days from 01.06.2001; the last day has a gap at hour 18, after the last day kept.
+        Dim strInput As String = writeHourly("PraepEnde", #6/1/2001#, 4,
+            Function(dt, h) If(dt.Day = 4 And h = 18, -9.9, If(h = 10, 1.5, 0)))
+
+        Kalibrator.importSeries(strInput)
+
+        Dim strLines() As String = File.ReadAllLines(Kalibrator.getDirectory(Kalibrator.strConstPathDays) & "PraepEnde_Tage.txt")
+        ' longest run 01.06. to 04.06. (3 days), 3 days written, 2 breaks (day 4 and the end of file)
+        Assert.Equal("01.06.2001;04.06.2001;3;3;2", strLines(0))
+        Assert.Equal("20010603;16;0", strLines(2 + 64))
+        Assert.Equal("20010604;15;0", strLines(2 + 87))
+        Assert.Equal(2 + 88, strLines.Length)
+    End Sub
+
 End Class
